@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Security.Cryptography
 Imports System.Text
-Imports ixledor.variables
+Imports ixledor.global.variables
 
 ''' <summary>
 ''' Encrypts and decrypts text with AES, deriving both key and IV from the licence's license_key as

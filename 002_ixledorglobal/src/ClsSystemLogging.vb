@@ -1,4 +1,4 @@
-Imports ixledor.variables
+Imports ixledor.global.variables
 Imports ixledor.database
 Imports System.Reflection
 ''' <summary>

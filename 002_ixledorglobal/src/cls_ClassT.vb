@@ -62,7 +62,7 @@ Public Class ClassT
                 ' Despite its name this argument is a database object. Nothing falls back to the
                 ' shared global database.
                 If _ConnectionString Is Nothing Then
-                    Conn = ixledor.database.variables.cls_database_global
+                    Conn = ixledor.global.variables.cls_database_global
                 Else
                     Conn = _ConnectionString
                 End If

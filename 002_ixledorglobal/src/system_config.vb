@@ -1251,7 +1251,7 @@ Public Class system_config
                 If formname <> Nothing Then lst_param.Add(New cls_item_value With {.item = "formname", .value = formname})
                 If modul_namespace <> Nothing Then lst_param.Add(New cls_item_value With {.item = "modul_namespace", .value = modul_namespace})
 
-                variables.cls_database_global.pus_fill_class(Me, tbl_sys_forms, lst_param)
+                variables.cls_database_global.pus_fill_class(Me, tbl_sys_forms, , lst_param)
                 Return Nothing
             Catch ex As Exception
                 Return ex

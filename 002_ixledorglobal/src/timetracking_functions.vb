@@ -1,8 +1,8 @@
 Imports ixledor.database
 Imports ixledor.global.data
 Imports ixledor.global.data.timetracking
-Imports system_config
-Imports variables
+Imports ixledor.global.system_config
+Imports ixledor.global.variables
 Imports System.Globalization
 Imports System.Data.SqlClient
 

@@ -44,7 +44,7 @@ Public Class accounting
 			Set(value As String)
 				' The code passes through pusf_value with 8 before it is stored. The short
 				' description below uses 100, while the long description is stored as given.
-				MyBase.prs_Property_Changed(Me._cost_unit, pusf_value(value, 8, False, "cost_unit"), "cost_unit")
+				MyBase.prs_Property_Changed(Me._cost_unit, functions.pusf_value(value, 8, False, "cost_unit"), "cost_unit")
 			End Set
 		End Property
 
@@ -53,7 +53,7 @@ Public Class accounting
 				Return Me._cost_unit_description
 			End Get
 			Set(value As String)
-				MyBase.prs_Property_Changed(Me._cost_unit_description, pusf_value(value, 100, False, "cost_unit_description"), "cost_unit_description")
+				MyBase.prs_Property_Changed(Me._cost_unit_description, functions.pusf_value(value, 100, False, "cost_unit_description"), "cost_unit_description")
 			End Set
 		End Property
 

@@ -1,6 +1,6 @@
 Imports ixledor.database
 Imports ixledor.global.variables
-Imports ixledor.staff
+Imports ixledor.global.data.staff
 
 Namespace data
 Partial Public Class timetracking

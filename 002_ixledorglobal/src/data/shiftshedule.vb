@@ -183,7 +183,7 @@ Partial Public Class timetracking
                 With cls_Shiftshedule_Worth
                     ' Time records are loaded by the booking Id, so the booking must be fetched or
                     ' created first.
-                    .cls_timebookings.lst_timerecords = timetracking.TimeRecords.pusf_fill_timerecords(.cls_timebookings.Id, False)
+                    .cls_timebookings.lst_timerecords = TimeRecords.pusf_fill_timerecords(.cls_timebookings.Id, False)
                     Me.List_Shiftshedule_Worth.Add(cls_Shiftshedule_Worth)
                     Dim list_Primary = New List(Of database.cls_item_value)
                     list_Primary.Add(New database.cls_item_value With {.item = "id", .value = cls_Shiftshedule_Worth.Id})

@@ -1,5 +1,5 @@
 Imports ixledor.database
-Imports ixledor.global.timetracking
+Imports ixledor.global.data.timetracking
 
 Namespace data
 Public Class staff

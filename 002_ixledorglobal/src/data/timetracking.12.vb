@@ -3,7 +3,7 @@ Option Explicit On
 Imports combit.ListLabel28
 Imports Independentsoft
 Imports ixledor.[global].variables
-Imports ixledor.[global].data.timetracking_functions
+Imports ixledor.[global].timetracking_functions
 Imports ixledor.[global].data.staff_functions
 Imports ixledor.[global].data.attendance_management_functions
 Imports ixledor.database

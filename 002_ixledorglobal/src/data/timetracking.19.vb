@@ -343,7 +343,7 @@ Partial Public Class timetracking
                         ' column shows running net hours instead.
                         If cls.Employee_assistant = False Then
                             Dim temp As Decimal = .Overtime_previous_month
-                            For Each tab In cls.lst_timebooking_listing_position
+                            For Each tab As Timebooking_Listing_Position In cls.lst_timebooking_listing_position
                                 ' Only positive targets enter the target sum, while net hours are
                                 ' summed for every day.
                                 If tab.Target_hours_decimal > 0 Then
@@ -394,7 +394,7 @@ Partial Public Class timetracking
                         Else
                             Dim Month_worktime As Decimal = Nothing
                             Dim Month_worktime_output As String = ""
-                            For Each tab In cls.lst_timebooking_listing_position
+                            For Each tab As Timebooking_Listing_Position In cls.lst_timebooking_listing_position
                                 Month_worktime += tab.Net_hours_decimal
                                 ' This is the running total of net hours so far, written into
                                 ' Month_overtime. After the loop, Month_worktime holds the month's

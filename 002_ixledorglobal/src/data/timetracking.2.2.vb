@@ -180,7 +180,7 @@ Partial Public Class timetracking
                 Dim holiday_ascension As cls_regular_holiday = New cls_regular_holiday With {
            ._holiday_date = holiday_easter._holiday_date.AddDays(39),
            ._name = "Christi Himmelfahrt",
-           ._type = Holiday_Types.ChristiHimmmelfahrt
+           ._type = Holiday_Types.ChristiHimmelfahrt
                         }
 
                 '49 Tage nach Ostersonntag
@@ -308,7 +308,7 @@ Partial Public Class timetracking
                         Return (countryState = Country_States.BadenWuerttemberg Or countryState = Country_States.Bayern Or _
                                countryState = Country_States.NordrheinWestfalen Or countryState = Country_States.RheinlandPfalz Or countryState = Country_States.Saarland)
 
-                    Case Holiday_Types.Reformationstag
+                    Case Holiday_Types.BussUndBettag
                         Return countryState = Country_States.Sachsen
 
                 End Select

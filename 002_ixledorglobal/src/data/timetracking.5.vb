@@ -5,17 +5,17 @@ Partial Public Class timetracking
     Partial Public Class cls_regular_holiday
         Inherits database.cls_functions
 
-        Public Enum Holiday_Type
-            Neujjahr_januar
+        Public Enum Holiday_Types
+            Neujahr
             HeiligeDreiKoenige
-            ErsterMai
+            TagDerArbeit
             MariaeHimmelfahrt
             TagDerDeutschenEinheit
             AllerHeiligen
             Weihnachten
             ErsterWeihnachtsfeiertag
             ZweiterWeihnachtsfeiertag
-            Neujjahr_Dezember
+            Silvester
             Ostersonntag
             Ostermontag
             Karfreitag
@@ -53,7 +53,7 @@ Partial Public Class timetracking
         Public Shared Function pusf_get_holidays_for_daterange_from_db(idClient As Guid, idLocation As Guid, dateFrom As Date, dateTo As Date, countryState As Country_States) As List(Of cls_regular_holiday)
             Try
                 Dim lstholidays = New List(Of cls_regular_holiday)
-                For year = dateFrom.Year To dateTo.Year
+                For year As Integer = dateFrom.Year To dateTo.Year
                     ' A year with no stored holidays for this client and location gets the regular
                     ' holidays of countryState. These are added as returned, without the range
                     ' check applied to stored holidays below.

@@ -1,5 +1,5 @@
 Imports ixledor.database
-Imports ixledor.global.data.timetracking_functions
+Imports ixledor.global.timetracking_functions
 Imports ixledor.global.variables
 
 Namespace data

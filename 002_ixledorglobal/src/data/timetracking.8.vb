@@ -2,7 +2,7 @@ Option Strict Off
 Imports ixledor.database
 Imports ixledor.[global].variables
 Imports System.Data.SqlClient
-Imports staff
+Imports ixledor.global.data.staff
 
 Namespace data
 Partial Public Class timetracking
@@ -369,7 +369,7 @@ Partial Public Class timetracking
                                     })
                 End If
                 Dim lst_employee As New List(Of cls_employee)
-                pus_fill_class(lst_employee, "tbl_md_employee", Nothing, filter_value, list_item_value, Nothing, True)
+                cls_database_global.pus_fill_class(lst_employee, "tbl_md_employee", Nothing, filter_value, list_item_value, Nothing, True)
                 ' CDate parses these strings with the current culture. They are read as
                 ' day.month.year only under a culture that uses that order.
                 Dim date_start_to As Date = CDate("01.01." & year.ToString)
@@ -490,7 +490,7 @@ Partial Public Class timetracking
                 End If
 
                 Dim lst_employee As New List(Of cls_employee)
-                pus_fill_class(lst_employee, cmd, True)
+                cls_database_global.pus_fill_class(lst_employee, cmd, True)
                 ' The same culture-dependent parsing as in the other fill method applies to every
                 ' date built from these strings.
                 Dim date_start_to As Date = CDate("01.01." & year.ToString)
@@ -549,31 +549,31 @@ Partial Public Class timetracking
                             cmd.Parameters.AddWithValue("@id_employee", employee.id)
                             cmd.Parameters.AddWithValue("@year", year)
                             cmd.Parameters.AddWithValue("@month", 1)
-                            .January_change = .January_change - puf_get_scalar(Of Decimal)(cmd)
+                            .January_change = .January_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             ' Only @month changes between the twelve runs; @id_employee and @year
                             ' keep their values.
                             cmd.Parameters("@month").Value = 2
-                            .February_change = .February_change - puf_get_scalar(Of Decimal)(cmd)
+                            .February_change = .February_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 3
-                            .March_change = .March_change - puf_get_scalar(Of Decimal)(cmd)
+                            .March_change = .March_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 4
-                            .April_change = .April_change - puf_get_scalar(Of Decimal)(cmd)
+                            .April_change = .April_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 5
-                            .May_change = .May_change - puf_get_scalar(Of Decimal)(cmd)
+                            .May_change = .May_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 6
-                            .June_change = .June_change - puf_get_scalar(Of Decimal)(cmd)
+                            .June_change = .June_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 7
-                            .July_change = .July_change - puf_get_scalar(Of Decimal)(cmd)
+                            .July_change = .July_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 8
-                            .August_change = .August_change - puf_get_scalar(Of Decimal)(cmd)
+                            .August_change = .August_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 9
-                            .September_change = .September_change - puf_get_scalar(Of Decimal)(cmd)
+                            .September_change = .September_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 10
-                            .October_change = .October_change - puf_get_scalar(Of Decimal)(cmd)
+                            .October_change = .October_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 11
-                            .November_change = .November_change - puf_get_scalar(Of Decimal)(cmd)
+                            .November_change = .November_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 12
-                            .December_change = .December_change - puf_get_scalar(Of Decimal)(cmd)
+                            .December_change = .December_change - cls_database_global.puf_get_scalar(Of Decimal)(cmd)
 
                             ' A new command is needed here because the Bookingtype differs. The
                             ' parameters are added again, since they belong to the previous
@@ -586,29 +586,29 @@ Partial Public Class timetracking
                             cmd.Parameters.AddWithValue("@id_employee", employee.id)
                             cmd.Parameters.AddWithValue("@year", year)
                             cmd.Parameters.AddWithValue("@month", 1)
-                            .January_change = .January_change + puf_get_scalar(Of Decimal)(cmd)
+                            .January_change = .January_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 2
-                            .February_change = .February_change + puf_get_scalar(Of Decimal)(cmd)
+                            .February_change = .February_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 3
-                            .March_change = .March_change + puf_get_scalar(Of Decimal)(cmd)
+                            .March_change = .March_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 4
-                            .April_change = .April_change + puf_get_scalar(Of Decimal)(cmd)
+                            .April_change = .April_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 5
-                            .May_change = .May_change + puf_get_scalar(Of Decimal)(cmd)
+                            .May_change = .May_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 6
-                            .June_change = .June_change + puf_get_scalar(Of Decimal)(cmd)
+                            .June_change = .June_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 7
-                            .July_change = .July_change + puf_get_scalar(Of Decimal)(cmd)
+                            .July_change = .July_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 8
-                            .August_change = .August_change + puf_get_scalar(Of Decimal)(cmd)
+                            .August_change = .August_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 9
-                            .September_change = .September_change + puf_get_scalar(Of Decimal)(cmd)
+                            .September_change = .September_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 10
-                            .October_change = .October_change + puf_get_scalar(Of Decimal)(cmd)
+                            .October_change = .October_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 11
-                            .November_change = .November_change + puf_get_scalar(Of Decimal)(cmd)
+                            .November_change = .November_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                             cmd.Parameters("@month").Value = 12
-                            .December_change = .December_change + puf_get_scalar(Of Decimal)(cmd)
+                            .December_change = .December_change + cls_database_global.puf_get_scalar(Of Decimal)(cmd)
                         End If
 
                         ' The balances are built only after the optional adjustments, so they
@@ -665,7 +665,7 @@ Partial Public Class timetracking
                     sql = "SELECT SUM(work_overtime_decimal) FROM tbl_td_time_bookings WHERE ID_Employee = @id_employee AND ([Date] >= @start_date AND [Date] <= @end_date)"
                 End If
                 ' Assigning to the function name sets the return value.
-                prsf_fill_overtime_decimal = puf_get_scalar(Of Decimal)(sql, list_item_value)
+                prsf_fill_overtime_decimal = cls_database_global.puf_get_scalar(Of Decimal)(sql, list_item_value)
             Catch ex As Exception
                 ' Any exception returns Nothing, which is 0 for a Decimal. A failed query
                 ' therefore gives the same value as a period without overtime.
@@ -689,7 +689,7 @@ Partial Public Class timetracking
                 ' that employee and year.
                 Dim sql As String = "SELECT TOP(1) lzk FROM tbl_md_employee_yearworth WHERE ID_Employee = @id_employee AND [year] = @year ORDER BY [month]"
 
-                prsf_fill_overtime_before = puf_get_scalar(Of Decimal)(sql, list_item_value)
+                prsf_fill_overtime_before = cls_database_global.puf_get_scalar(Of Decimal)(sql, list_item_value)
             Catch ex As Exception
                 ' Any exception returns Nothing, which is 0 for a Decimal. A failed lookup
                 ' therefore gives the same value as an opening balance of zero.

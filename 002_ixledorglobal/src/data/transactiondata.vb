@@ -1,6 +1,6 @@
 Imports ixledor.database
 Imports ixledor.global.system_config
-Imports ixledor.global.masterdata
+Imports ixledor.global.data.masterdata
 
 
 Namespace data

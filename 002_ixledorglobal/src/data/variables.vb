@@ -4,6 +4,7 @@ Namespace data
 ''' Shared field: every caller reads and writes the same Guid.
 ''' </summary>
 Public Class variables
+    Inherits Global.ixledor.global.variables
     Public Shared ixledor_guid As Guid
 
 End Class
