@@ -222,12 +222,9 @@ Public Class timetracking_functions
         Try
             Dim dateFrom As Date = CDate("01.01." & year.ToString)
             Dim dateTo As Date = dateFrom.AddYears(1).AddDays(-1)
-            Dim ts As TimeSpan = dateTo.Subtract(dateFrom)
-            Dim result As Double = ts.TotalDays / 7
 
-            ' The span is 364 days in a common year and 365 in a leap year. That gives 364 / 7 =
-            ' 52 and 365 / 7 ≈ 52.14, so the result is 53 exactly in leap years.
-            If result <= 52 Then Return 52 Else Return 53
+            ' Under ISO 8601 a year has 53 calendar weeks when it starts or ends on a Thursday.
+            If dateFrom.DayOfWeek = DayOfWeek.Thursday OrElse dateTo.DayOfWeek = DayOfWeek.Thursday Then Return 53 Else Return 52
         Catch ex As Exception
             Throw ex
         End Try

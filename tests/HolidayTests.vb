@@ -1,0 +1,47 @@
+Imports H = ixledor.global.data.timetracking.cls_regular_holiday
+
+Public Class HolidayTests
+    Public Sub New()
+        UseGermanCulture()
+    End Sub
+
+    Private Shared Function DateOf(lst As List(Of H), name As String) As Date
+        Return lst.Single(Function(h) h.Name = name).Holiday_date
+    End Function
+
+    <Fact>
+    Public Sub G8_easter_sunday_and_movable_feasts()
+        Dim y2024 = H.pusf_get_all_holidays_for_year(2024)
+        Assert.Equal(17, y2024.Count)
+        Assert.Equal(#3/31/2024#, DateOf(y2024, "Ostersonntag"))
+        Assert.Equal(#4/20/2025#, DateOf(H.pusf_get_all_holidays_for_year(2025), "Ostersonntag"))
+        Assert.Equal(#3/29/2024#, DateOf(y2024, "Karfreitag"))
+        Assert.Equal(#4/1/2024#, DateOf(y2024, "Ostermontag"))
+        Assert.Equal(#5/9/2024#, DateOf(y2024, "Christi Himmelfahrt"))
+        Assert.Equal(#5/20/2024#, DateOf(y2024, "Pfingstmontag"))
+        Assert.Equal(#5/30/2024#, DateOf(y2024, "Fronleichnam"))
+        Assert.Equal(#10/3/2024#, DateOf(y2024, "Tag der deutschen Einheit"))
+    End Sub
+
+    <Fact>
+    Public Sub G8_easter_gauss_exceptions_and_bounds()
+        ' 1981/2076: April 19 instead of 26; 1954/2049: April 18 instead of 25; earliest and latest.
+        For Each expected In {#4/19/1981#, #4/19/2076#, #4/18/1954#, #4/18/2049#, #4/25/2038#, #3/22/2285#}
+            Assert.Equal(expected, DateOf(H.pusf_get_all_holidays_for_year(expected.Year), "Ostersonntag"))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub G8_holidays_per_federal_state()
+        Dim names = Function(s As H.Country_States) H.pusf_get_holidays_for_year_and_countrystate(2024, s).Select(Function(h) h.Name).ToList()
+        Dim regional = {"Heilige Drei Könige", "Fronleichnam", "Mariä Himmelfahrt", "Allerheiligen"}
+        Assert.Equal(17, names(H.Country_States.Bayern).Count)
+        Dim berlin = names(H.Country_States.Berlin)
+        Assert.Equal(13, berlin.Count)
+        Assert.Empty(berlin.Intersect(regional))
+        Assert.Equal({"Fronleichnam"}, names(H.Country_States.Hessen).Intersect(regional))
+        Assert.Equal({"Heilige Drei Könige"}, names(H.Country_States.SachsenAnhalt).Intersect(regional))
+        Assert.Equal({"Mariä Himmelfahrt", "Allerheiligen", "Fronleichnam"}, names(H.Country_States.Saarland).Intersect(regional))
+        Assert.Equal({"Allerheiligen", "Fronleichnam"}, names(H.Country_States.NordrheinWestfalen).Intersect(regional))
+    End Sub
+End Class
