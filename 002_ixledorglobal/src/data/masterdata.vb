@@ -800,19 +800,17 @@ Public Class masterdata
             Try
 
                 Dim _m As String = ""
-                ' IsNot compares object references, so this test is a check for identity with the
-                ' literal "", not for content. A non-empty value is added with a trailing space,
-                ' ready for the title.
-                If _article_number IsNot Nothing AndAlso _article_number IsNot "" Then
+                ' A non-empty value is added with a trailing space, ready for the title.
+                If _article_number IsNot Nothing AndAlso _article_number <> "" Then
                     _m = _article_number & " "
                 End If
-                If _article_title IsNot Nothing AndAlso _article_title IsNot "" Then
+                If _article_title IsNot Nothing AndAlso _article_title <> "" Then
                     _m &= _article_title & vbNewLine
                 End If
-                If _article_description IsNot Nothing AndAlso _article_description IsNot "" Then
+                If _article_description IsNot Nothing AndAlso _article_description <> "" Then
                     _m &= _article_description & vbNewLine
                 End If
-                If _article_additional_text IsNot Nothing AndAlso _article_additional_text IsNot "" Then
+                If _article_additional_text IsNot Nothing AndAlso _article_additional_text <> "" Then
                     _m &= _article_additional_text & vbNewLine
                 End If
 

@@ -536,7 +536,7 @@ Namespace data
                     Select Case receiptType
                         Case "offer" : pusf_Get_Receipt_Number = 10
                         Case "contract" : pusf_Get_Receipt_Number = 20
-                        Case "service" : pusf_Get_Receipt_Number = 30
+                        Case "service_contract" : pusf_Get_Receipt_Number = 30
                         Case "delivery_note" : pusf_Get_Receipt_Number = 40
                         Case "invoice" : pusf_Get_Receipt_Number = 50
                         Case "cancellation_invoice" : pusf_Get_Receipt_Number = 60
@@ -1889,23 +1889,23 @@ Namespace data
             Private Sub ps_address()
                 Try
                     _address = ""
-                    If _salutation IsNot Nothing AndAlso _salutation IsNot "" Then
+                    If _salutation IsNot Nothing AndAlso _salutation <> "" Then
                         _address &= _salutation & vbCrLf
                     End If
 
-                    If _name IsNot Nothing AndAlso _name IsNot "" Then
+                    If _name IsNot Nothing AndAlso _name <> "" Then
                         _address &= _name & vbCrLf
                     End If
 
-                    If _name2 IsNot Nothing AndAlso _name2 IsNot "" Then
+                    If _name2 IsNot Nothing AndAlso _name2 <> "" Then
                         _address &= _name2 & vbCrLf
                     End If
 
-                    If _additional IsNot Nothing AndAlso _additional IsNot "" Then
+                    If _additional IsNot Nothing AndAlso _additional <> "" Then
                         _address &= _additional & vbCrLf
                     End If
 
-                    If _street IsNot Nothing AndAlso _street IsNot "" Then
+                    If _street IsNot Nothing AndAlso _street <> "" Then
                         _address &= _street & vbCrLf
                     End If
 
@@ -2078,7 +2078,7 @@ Namespace data
 
                     End If
 
-                    pf_round(_net_amount, 2)
+                    _net_amount = pf_round(_net_amount, 2)
 
                     ' VAT example: net 180 at 19 percent gives 34.2 VAT and a gross of 214.2. A
                     ' zero rate or a zero net gives zero VAT.
