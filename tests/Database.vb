@@ -5,7 +5,8 @@ Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' Before the database tests: a fresh database on the SQL Server of the setting "ixledor" (the
-''' stand-in), both schemas loaded through SqlClient, and the session set as the ERP sets it.
+''' stand-in; the environment variable IXLEDOR_CONNECTION overrides it), both schemas loaded through
+''' SqlClient, and the session set as the ERP sets it.
 ''' </summary>
 Public Class DatabaseFixture
     Public Shared ReadOnly id_client As Guid = Guid.NewGuid
@@ -15,7 +16,7 @@ Public Class DatabaseFixture
 
     Public Sub New()
         UseGermanCulture()
-        Dim builder As New SqlConnectionStringBuilder(ConfigurationManager.ConnectionStrings("ixledor").ConnectionString)
+        Dim builder As New SqlConnectionStringBuilder(If(Environment.GetEnvironmentVariable("IXLEDOR_CONNECTION"), ConfigurationManager.ConnectionStrings("ixledor").ConnectionString))
         Dim name = builder.InitialCatalog
         builder.InitialCatalog = "master"
         Using conn As New SqlConnection(builder.ConnectionString), cmd As New SqlCommand("DROP DATABASE IF EXISTS [" & name & "]; CREATE DATABASE [" & name & "]", conn)
