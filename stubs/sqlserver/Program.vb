@@ -188,7 +188,7 @@ Friend Class Session
             ElseIf TypeOf ex Is TsqlException Then
                 number = 102
             End If
-            Console.Error.WriteLine("sqlserver stand-in: " & ex.Message & vbLf & "  T-SQL: " & sql & If(current Is Nothing, "", vbLf & "  MariaDB: " & current.Sql))
+            Console.Error.WriteLine("sqlserver stand-in: " & If(Program.Trace, ex.ToString(), ex.Message) & vbLf & "  T-SQL: " & sql & If(current Is Nothing, "", vbLf & "  MariaDB: " & current.Sql))
             tds.ErrorToken(number, ex.Message)
             failed = True
         End Try
@@ -287,7 +287,10 @@ Friend Class Session
             c.Kind = ColKind.Float
         ElseIf type Is GetType(Decimal) OrElse type Is GetType(ULong) Then
             c.Kind = ColKind.Decimal
-            Dim scale = If(IsDBNull(row("NumericScale")), 0, Math.Min(Convert.ToInt32(row("NumericScale")), 28))
+            ' Expressions on user variables come with MariaDB's open scale (30 and more): keep 10 places,
+            ' so that the value still fits the client's System.Decimal.
+            Dim scale = If(IsDBNull(row("NumericScale")), 0, Convert.ToInt32(row("NumericScale")))
+            If scale > 20 Then scale = 10
             Dim precision = If(IsDBNull(row("NumericPrecision")), 38, Convert.ToInt32(row("NumericPrecision")))
             c.Precision = CByte(Math.Max(Math.Min(precision, 38), scale + 1))
             c.Scale = CByte(scale)

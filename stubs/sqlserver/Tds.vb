@@ -133,6 +133,7 @@ Friend Class TdsStream
     Private ReadOnly net As Stream
     Private ReadOnly buf As New MemoryStream
     Public PacketSize As Integer = 4096
+    Private rowStart As Long = -1
 
     Public Sub New(net As Stream)
         Me.net = net
@@ -174,7 +175,7 @@ Friend Class TdsStream
 
     Public Sub Bytes(v As Byte())
         buf.Write(v, 0, v.Length)
-        If buf.Length >= PacketSize * 4 Then Send(False)
+        If rowStart < 0 AndAlso buf.Length >= PacketSize * 4 Then Send(False)
     End Sub
 
     Public Sub U16(v As Integer)
@@ -296,10 +297,19 @@ Friend Class TdsStream
 
     ''' <summary>One ROW token; values are already .NET values (DBNull for NULL).</summary>
     Public Sub Row(cols As List(Of TdsColumn), values As Object())
-        B(&HD1)
-        For i = 0 To cols.Count - 1
-            WriteValue(cols(i), values(i))
-        Next
+        rowStart = buf.Length
+        Try
+            B(&HD1)
+            For i = 0 To cols.Count - 1
+                WriteValue(cols(i), values(i))
+            Next
+        Catch
+            buf.SetLength(rowStart)   ' a value that cannot be sent leaves no half row behind
+            Throw
+        Finally
+            rowStart = -1
+        End Try
+        If buf.Length >= PacketSize * 4 Then Send(False)
     End Sub
 
     Private Sub WriteValue(c As TdsColumn, v As Object)
@@ -341,7 +351,7 @@ Friend Class TdsStream
             Case ColKind.Decimal
                 Dim d = Decimal.Round(Convert.ToDecimal(v), c.Scale, MidpointRounding.AwayFromZero)
                 Dim bits = Decimal.GetBits(d)
-                Dim mant = (New BigInteger(CUInt(bits(2))) << 64) + (New BigInteger(CUInt(bits(1))) << 32) + New BigInteger(CUInt(bits(0)))
+                Dim mant = (New BigInteger(CLng(bits(2)) And &HFFFFFFFFL) << 64) + (New BigInteger(CLng(bits(1)) And &HFFFFFFFFL) << 32) + New BigInteger(CLng(bits(0)) And &HFFFFFFFFL)
                 mant *= BigInteger.Pow(10, c.Scale - ((bits(3) >> 16) And &HFF))
                 Dim size = DecimalBytes(c.Precision)
                 Dim mag = mant.ToByteArray()
