@@ -1,5 +1,6 @@
 Imports System.Configuration
 Imports System.Globalization
+Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports Infragistics.Win.UltraWinGrid
 Imports ixledor.infragisticstools
@@ -8,7 +9,7 @@ Imports Holiday = ixledor.global.data.timetracking.cls_regular_holiday
 ''' <summary>
 ''' What the ERP does at start (culture, database from the setting, session), then one job of each
 ''' library: a year's public holidays stored and read back (002), a grid formatted and its layout
-''' saved and loaded for the user (001). The database must already hold both schemas.
+''' saved and loaded for the user (001). A database without tables gets both schemas first.
 ''' </summary>
 Module Program
     Sub Main()
@@ -17,6 +18,13 @@ Module Program
         Dim conn_str = ConfigurationManager.ConnectionStrings("ixledor").ConnectionString
         variables.cls_database_global = New ixledor.database.Database_Mssql(conn_str, Guid.Empty)
         variables.cls_database_erp = variables.cls_database_global
+        If Not variables.cls_database_global.puf_check_table_exists("tbl_sys_holiday") Then
+            For Each file In {"002_ixledorglobal.sql", "001_ixledorinfragisticstools.sql"}
+                For Each statement In Regex.Split(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", file)), ";[ \t]*\r?$", RegexOptions.Multiline)
+                    If Regex.Replace(statement, "--.*", "").Trim <> "" Then variables.cls_database_global.puf_create_table(statement)
+                Next
+            Next
+        End If
         With system_config.pcls_credentials
             .id_user = Guid.NewGuid : .id_client = Guid.NewGuid : .id_location = Guid.NewGuid
             .user_name = "example" : .client_name = "Beispiel GmbH" : .language = "Deutsch"
