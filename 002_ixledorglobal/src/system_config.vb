@@ -680,7 +680,7 @@ Public Class system_config
 
         Public Shared Sub pss_fill(_list As List(Of cls_forms.inscriptions), form As String)
             On Error Resume Next
-            Dim dt As DataTable = Nothing
+            Dim dt As DataTable = variables.cls_database_global.puf_fill_datatable(Nothing, "tbl_sys_inscriptions", New List(Of cls_item_value) From {New cls_item_value With {.item = "form", .value = form}})
             For Each row As DataRow In dt.Rows
                 _list.Add(New cls_forms.inscriptions(CStr(row("form")), CStr(row("control")), CStr(row("name")), CStr(row("text")), CStr(row("language")), 0))
             Next
@@ -1266,7 +1266,7 @@ Public Class system_config
     ''' </summary>
     Public Shared Function SetForm(_Me As Object, ByRef _Form As cls_forms) As cls_sys_forms
         Try
-            If _Form Is Nothing Then
+            If _Form IsNot Nothing Then
                 With _Form
                     .displayname = _Me.Text
                     .formname = _Me.Name
@@ -2484,9 +2484,12 @@ Public Class system_config
         Public Sub pus_fill(id_client As Guid, id_location As Guid, receipt As String, selected_date As Date, table As String)
             Try
                 Dim lst_param As New List(Of cls_item_value)
-                ' The date lookup uses only the start_date condition. Client, location and receipt
-                ' are not part of it.
-                lst_param.Add(New cls_item_value With {.item = "start_date", .value = selected_date, .Operator = cls_item_value.Operator_Type.math_G_E})
+                ' The date lookup picks the newest start_date of this client, location and receipt
+                ' that is not after selected_date: the range in force on that date.
+                lst_param.Add(New cls_item_value With {.item = "id_client", .value = id_client})
+                lst_param.Add(New cls_item_value With {.item = "id_location", .value = id_location})
+                lst_param.Add(New cls_item_value With {.item = "receipt", .value = receipt})
+                lst_param.Add(New cls_item_value With {.item = "start_date", .value = selected_date, .Operator = cls_item_value.Operator_Type.LesserEqual})
 
                 Dim date_select As Date = cls_database_global.puf_get_scalar_object(Of Date)("MAX(start_date)", table, lst_param)
 
@@ -2538,11 +2541,9 @@ Public Class system_config
                     ' so 10^Fixed_length plus Number must stay within Integer range, which keeps
                     ' Fixed_length at 9 or below.
                     Dim int_number As Integer = (10 ^ Fixed_length) + Me.Number
-                    ' Only the last Fixed_length digits survive, and higher digits of Number are
-                    ' dropped. CInt turns the cut string back into a plain integer before it is
-                    ' appended.
-                    int_number = CInt(int_number.ToString.Substring(int_number.ToString.Length - Fixed_length, Fixed_length))
-                    str_number &= int_number.ToString
+                    ' Only the last Fixed_length digits survive, leading zeros included, and higher
+                    ' digits of Number are dropped: Fixed_length 4 and Number 17 give "0017".
+                    str_number &= int_number.ToString.Substring(int_number.ToString.Length - Fixed_length, Fixed_length)
                 End If
                 Return str_number
             Catch ex As Exception
@@ -2774,7 +2775,7 @@ Public Class system_config
 
                 Dim Sorting As New List(Of cls_item_value)
                 Sorting.Add(New cls_item_value With {.item = "number_worth"})
-                variables.cls_database_global.pus_fill_class(Of cls_values)(lst_masterdata, "tbl_sys_values", , lst_where, , , True)
+                variables.cls_database_global.pus_fill_class(Of cls_values)(lst_masterdata, "tbl_sys_values", , lst_where, Sorting, , True)
                 Return lst_masterdata
             Catch ex As Exception
                 Throw ex

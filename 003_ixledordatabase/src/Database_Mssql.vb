@@ -153,13 +153,22 @@ Public Class Database_Mssql
                 If prop IsNot Nothing Then map.Add(New KeyValuePair(Of Integer, PropertyInfo)(i, prop))
             Next
             While reader.Read
-                Dim obj = Activator.CreateInstance(type)
+                Dim obj = prf_new(type)
                 prs_set_row(obj, reader, map, table)
                 result.Add(obj)
                 If only_first Then Exit While
             End While
         End Using
         Return result
+    End Function
+
+    ''' <summary>
+    ''' A new object of type, also where its only constructor has optional parameters (cls_sys_forms).
+    ''' </summary>
+    Private Shared Function prf_new(type As Type) As Object
+        Dim ctor = type.GetConstructors.FirstOrDefault(Function(c) c.GetParameters.Length > 0 AndAlso c.GetParameters.All(Function(p) p.IsOptional))
+        If ctor Is Nothing OrElse type.GetConstructor(Type.EmptyTypes) IsNot Nothing Then Return Activator.CreateInstance(type)
+        Return ctor.Invoke(ctor.GetParameters.Select(Function(p) p.DefaultValue).ToArray)
     End Function
 
     Private Shared Sub prs_set_row(obj As Object, reader As IDataRecord, map As List(Of KeyValuePair(Of Integer, PropertyInfo)), table As String)
