@@ -285,12 +285,12 @@ Public Class cls_infragistics
   Public Shared Function ObjectPosition(_ClsForm As system_config.cls_forms, _Object As Control) As system_config.ObjectPosition
     Dim _result As New system_config.ObjectPosition
     Try
-      Dim _lst_item_value As New List(Of database.cls_item_value)
-      _lst_item_value.Add(New database.cls_item_value With {.item = "Form", .value = _ClsForm.formname})
-      _lst_item_value.Add(New database.cls_item_value With {.item = "Object", .value = _Object.Name})
-      _lst_item_value.Add(New database.cls_item_value With {.item = "IDUser", .value = system_config.pcls_credentials.id_user})
-      _lst_item_value.Add(New database.cls_item_value With {.item = "IDMandant", .value = system_config.pcls_credentials.id_client})
-      variables.cls_database_global.pus_fill_class(_result, "tbl_sys_user_settings_objects", Nothing, _lst_item_value, Nothing, Nothing)
+      Dim _cmd As New SqlClient.SqlCommand("SELECT X AS PosX, Y AS PosY FROM tbl_sys_user_settings_objects WHERE Form = @Form AND Object = @Object AND IDUser = @IDUser AND IDMandant = @IDMandant")
+      _cmd.Parameters.AddWithValue("@Form", _ClsForm.formname)
+      _cmd.Parameters.AddWithValue("@Object", _Object.Name)
+      _cmd.Parameters.AddWithValue("@IDUser", system_config.pcls_credentials.id_user)
+      _cmd.Parameters.AddWithValue("@IDMandant", system_config.pcls_credentials.id_client)
+      variables.cls_database_global.pus_fill_class(_result, _cmd)
 
       Return _result
     Catch ex As Exception
@@ -559,7 +559,7 @@ Public Class cls_infragistics
           Using _reader As SqlClient.SqlDataReader = _cmd.ExecuteReader()
             Do While _reader.Read()
               If _reader("control").ToString = "ultrawingrid" Then
-                CType(_reader("name"), Infragistics.Win.UltraWinGrid.UltraGrid).DisplayLayout.Bands(CInt(_reader("band2"))).Columns(_reader("name2").ToString).Header.Caption = _reader("text2").ToString
+                CType(Application.OpenForms(_form).Controls.Find(_reader("name").ToString, True)(0), Infragistics.Win.UltraWinGrid.UltraGrid).DisplayLayout.Bands(CInt(_reader("band2"))).Columns(_reader("name2").ToString).Header.Caption = _reader("text2").ToString
               End If
             Loop
           End Using
