@@ -308,13 +308,12 @@ CREATE TABLE [tbl_sys_masterdata_numbers] (
     [Id] uniqueidentifier,
     [Id_client] uniqueidentifier,
     [Id_location] uniqueidentifier,
-    [Type] nvarchar(255),
+    [Receipt] nvarchar(255),
     [Start_date] datetime,
     [Start] nvarchar(255),
     [Binding_character] nvarchar(255),
-    [Number] nvarchar(255),
-    [Fixed_lenght] nvarchar(255),
-    [Receipt] nvarchar(255)
+    [Number] int,
+    [Fixed_length] int
 );
 
 CREATE TABLE [tbl_md_OperationGroup] (

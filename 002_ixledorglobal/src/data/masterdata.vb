@@ -9,7 +9,7 @@ Public Class masterdata
 
     ''' <summary>
     ''' Number range record. Its properties store values directly, without prs_Property_Changed.
-    ''' Number and Fixed_lenght are strings and are only converted to numbers in the two shared
+    ''' Number and Fixed_length are strings and are only converted to numbers in the two shared
     ''' functions below.
     ''' </summary>
     Class cls_receipt_numbers
@@ -97,7 +97,7 @@ Public Class masterdata
             End Set
         End Property
 
-        Property Fixed_lenght() As String
+        Property Fixed_length() As String
             Get
                 Return _fixed_lenght
             End Get
@@ -141,13 +141,13 @@ Public Class masterdata
                 ixledor.[global].variables.cls_database_global.pus_fill_class(Of cls_receipt_numbers)(cRN, SQL, Nothing)
 
                 Dim num As Integer = 0
-                ' Fixed_lenght and Number are held as strings and converted here. With
-                ' Fixed_lenght "4" and Number "17", num is 10^4 + 17 = 10017. With Fixed_lenght
+                ' Fixed_length and Number are held as strings and converted here. With
+                ' Fixed_length "4" and Number "17", num is 10^4 + 17 = 10017. With Fixed_length
                 ' "0", Number "17" is used as it stands, giving 17. num is an Integer, so from a
                 ' length of 10 upward 10^length is beyond its range and CInt throws
                 ' OverflowException.
-                If CDbl(cRN.Fixed_lenght) > 0 Then
-                    num = CInt(10 ^ CDbl(cRN.Fixed_lenght) + CDbl(cRN.Number))
+                If CDbl(cRN.Fixed_length) > 0 Then
+                    num = CInt(10 ^ CDbl(cRN.Fixed_length) + CDbl(cRN.Number))
                 Else
                     num = CInt(cRN.Number)
                 End If
