@@ -767,7 +767,7 @@ Public Class staff
 
         ''' <summary>
         ''' Rows are matched on the Id column. All cards in lst_timecard are passed in and then
-        ''' accepted after the write.
+        ''' accepted after the write; the cards in lst_timecard_delete are deleted.
         ''' </summary>
         Private Sub prs_Save_Timecard()
             Try
@@ -776,7 +776,8 @@ Public Class staff
 
                 variables.cls_database_global.pus_save_class(lst_timecard, "tbl_md_employee_timecard", Nothing, lst, Nothing, False)
                 variables.cls_database_global.pus_Accept_Changes(lst_timecard)
-
+                variables.cls_database_global.pus_delete_class(lst_timecard_delete, "tbl_md_employee_timecard", lst, False)
+                lst_timecard_delete.Clear()
 
             Catch ex As Exception
                 Throw ex
@@ -802,7 +803,7 @@ Public Class staff
         ''' pending deletion shows a change. Checking stops at the first hit, so the order does not
         ''' affect the result.
         ''' </summary>
-        Public Function puf_getChangestate() As Boolean
+        Public Overrides Function puf_getChangestate() As Boolean
             Try
 
                 If Me.isChanged = True Or Me.isNew = True Then
@@ -1397,7 +1398,7 @@ Public Class staff
 
         ''' <summary>
         ''' Returns the power factor row for selectedDate, or Nothing when the employee has none.
-        ''' The rows are taken in load order and are not sorted.
+        ''' The rows are sorted by From, so the earliest one is the fallback.
         ''' </summary>
         Public Shared Function pusf_get_powerfactor(idEmployee As Guid, selectedDate As DateTime) As cls_employee_power_factor
             Try
@@ -1408,20 +1409,20 @@ Public Class staff
                 variables.cls_database_global.pus_fill_class(Of cls_employee_power_factor)(lst_pf, "tbl_md_employee_power_factor", Nothing, lst_condi, Nothing, Nothing, True)
 
                 Dim returnValue As cls_employee_power_factor = Nothing
-
+                lst_pf.Sort(Function(x, y) x.From.CompareTo(y.From))
 
                 'Get current Powerfactor Definition
                 'Hier wird das Datum mit dem From verglichen und halt das passende ausgesucht
 
                 For Each pf As cls_employee_power_factor In lst_pf
-                    ' The first loaded row becomes the candidate whatever its From date.
+                    ' The earliest row becomes the candidate whatever its From date.
                     If returnValue Is Nothing Then
                         returnValue = pf
                     Else
                         ' A later row replaces the candidate only if its From is on or before
-                        ' selectedDate and after the candidate's From. Example: rows loaded as day
-                        ' 10 then day 20 give the day 10 row for selectedDate day 15 and the day
-                        ' 20 row for selectedDate day 25.
+                        ' selectedDate and after the candidate's From. Example: rows of day 10 and
+                        ' day 20 give the day 10 row for selectedDate day 15 and the day 20 row for
+                        ' selectedDate day 20 or later.
                         If DateTime.Compare(pf.From, selectedDate) <= 0 Then
                             If DateTime.Compare(returnValue.From, pf.From) < 0 Then
                                 returnValue = pf
@@ -1515,8 +1516,8 @@ Public Class staff
 
         ''' <summary>
         ''' Returns the group record that applies on currentDate, or Nothing when the employee has
-        ''' no history rows. The result is the latest entry dated strictly before currentDate, so an
-        ''' entry dated exactly on currentDate is not picked. When no entry lies before currentDate,
+        ''' no history rows. The result is the latest entry dated on or before currentDate, as in
+        ''' puss_set_current_shiftshedulegroup_config. When no entry lies on or before currentDate,
         ''' the earliest entry is returned.
         ''' </summary>
         Public Shared Function pusf_get_current_shiftshedulegroup(idEmployee As Guid, currentDate As DateTime) As system_config.cls_values
@@ -1538,10 +1539,10 @@ Public Class staff
                     If returnValue Is Nothing Then
                         returnValue = itm
                     Else
-                        ' Example: with entries on day 10 and day 20, currentDate day 20 gives the
-                        ' day 10 entry, and currentDate day 21 gives the day 20 entry. Currentdate
+                        ' Example: with entries on day 10 and day 20, currentDate day 19 gives the
+                        ' day 10 entry, and currentDate day 20 gives the day 20 entry. Currentdate
                         ' day 5 gives the day 10 entry as the fallback.
-                        If DateTime.Compare(returnValue.Change_date, itm.Change_date) < 0 And DateTime.Compare(itm.Change_date, currentDate) < 0 Then
+                        If DateTime.Compare(returnValue.Change_date, itm.Change_date) < 0 And DateTime.Compare(itm.Change_date, currentDate) <= 0 Then
                             returnValue = itm
                         End If
                     End If
