@@ -2486,7 +2486,7 @@ Public Class system_config
                 Dim lst_param As New List(Of cls_item_value)
                 ' The date lookup uses only the start_date condition. Client, location and receipt
                 ' are not part of it.
-                lst_param.Add(New cls_item_value With {.item = "start_date", .value = selected_date, .Operator = cls_item_value.Operator_Type.math_G_E})
+                lst_param.Add(New cls_item_value With {.item = "start_date", .value = selected_date, .Operator = cls_item_value.Operator_Type.smaller_equal})
 
                 Dim date_select As Date = cls_database_global.puf_get_scalar_object(Of Date)("MAX(start_date)", table, lst_param)
 

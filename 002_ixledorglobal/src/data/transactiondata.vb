@@ -2315,8 +2315,8 @@ Namespace data
 
             ''' <summary>
             ''' Copies a list of source positions into this receipt. With copy False, each new line
-            ''' is linked to its source and takes only the quantity not yet carried. Source states
-            ''' are read here but not changed.
+            ''' is linked to its source and takes only the quantity not yet carried, which is then
+            ''' booked into the source position's state, and the source receipt's state follows.
             ''' </summary>
             Public Sub pus_takeover(receipt As String, takeover_receipt As String, receipt_position As String, List_Takeover As List(Of cls_position), copy As Boolean, receipt_before As Integer, takeover_receipt_number As String, takeover_receipt_date As Date, receipt_type As Integer, cls_form As cls_forms)
                 Try
@@ -2359,6 +2359,8 @@ Namespace data
                             .decimal_places = decimal_places
                             If copy = False Then
                                 .Takeover_id = cls_position_takeover.id
+                                .id_takeover = cls_position_takeover.id
+                                List_Position.Add(cls_position)
                                 .Takeover_receipt_before = receipt_before
                                 .Takeover_receipt_date = takeover_receipt_date
                                 .Takeover_receipt_number = takeover_receipt_number
@@ -2371,6 +2373,10 @@ Namespace data
                         End With
 
                         cls_position.puos_save(cls_form)
+                    Next
+                    prs_Save_Takeover_Changes(List_Position, False)
+                    For Each item In List_Position
+                        prs_check_receipt_state(item.Takeover_id, "receipt_position", "receipt")
                     Next
                     ' No list is passed, so the receipt totals are re-derived from the stored
                     ' total only.
@@ -2537,6 +2543,7 @@ Namespace data
                     ' sourceReceiptType may come with or without the "tbl_td_" prefix.
                     If Left(sourceReceiptType, 7) = "tbl_td_" Then
                         sourceReceipt = sourceReceiptType
+                        sourceReceiptType = Mid(sourceReceiptType, 8)
                     Else
                         sourceReceipt = "tbl_td_" & sourceReceiptType
                     End If
@@ -2589,8 +2596,8 @@ Namespace data
                     End With
                     Call cls_position.puos_save(cls_form)
                     ' The quantity actually saved is what gets added to the source state, so a
-                    ' line started at 0 adds nothing.
-                    prs_AddQuantityToState(sourceIdPosition, sourceReceiptType, cls_position.quantity)
+                    ' line started at 0 adds nothing, and a copy adds nothing.
+                    If copy = False Then prs_AddQuantityToState(sourceIdPosition, sourceReceiptType, cls_position.quantity)
 
 
                     Return cls_position.id
@@ -3995,21 +4002,21 @@ Namespace data
                             ' case stores it unrounded.
                             _weight_summary = pf_round(_weight * _quantity, 2)
                         ' Changing the discount type drops every discount. The net unit price
-                        ' becomes the retail price and the line total becomes price times
-                        ' quantity. Example: price 50 and quantity 4 give net 50 and net summary
-                        ' 200.
+                        ' becomes the retail price plus the retooling share and the line total
+                        ' becomes price times quantity plus the retooling summary. Example: price
+                        ' 50 and quantity 4 without retooling give net 50 and net summary 200.
                         Case "set_discount_type"
                             _discount_percent = 0
                             _discount_amount = 0
                             _discount_summary = 0
-                            _retail_net_price = pf_round(Me._retail_price, 2)
+                            _retail_net_price = pf_round(Me._retail_price + _retooling_price, 2)
 
-                            _retail_price_summary = pf_round(_retail_net_price * _quantity)
-                            _retail_net_price_summary = pf_round(_retail_price_summary - _discount_summary, 2)
+                            _retail_price_summary = pf_round(_retail_price * _quantity)
+                            _retail_net_price_summary = pf_round(_retail_price_summary - _discount_summary + _retooling_price_summary, 2)
                         ' After a percent change in percent mode the amount is derived from it. In
                         ' any other mode the percent is recomputed from the existing amount, so
-                        ' the entered percent does not stay. The net values below leave the
-                        ' retooling share out, unlike the set_quantity case.
+                        ' the entered percent does not stay. The net values include the retooling
+                        ' share, as in the set_quantity case.
                         Case "set_discount_percent"
                             If _discount_type = "percent" Then
                                 ' calculate price of discount
@@ -4027,10 +4034,10 @@ Namespace data
                                 ' no calculation, Discount_amout = Amount
 
                             End If
-                            _retail_net_price = pf_round(_retail_price - _discount_amount, 2)
+                            _retail_net_price = pf_round(_retail_price - _discount_amount + _retooling_price, 2)
                             _discount_summary = pf_round(_discount_amount * _quantity)
                             _retail_price_summary = pf_round(_retail_price * _quantity)
-                            _retail_net_price_summary = pf_round(_retail_price_summary - _discount_summary, 2)
+                            _retail_net_price_summary = pf_round(_retail_price_summary - _discount_summary + _retooling_price_summary, 2)
 
                         ' This mirrors set_discount_percent. In amount mode the percent follows
                         ' the amount; otherwise the amount is recomputed from the existing
@@ -4055,13 +4062,13 @@ Namespace data
 
 
                             End If
-                            _retail_net_price = pf_round(_retail_price - _discount_amount)
+                            _retail_net_price = pf_round(_retail_price - _discount_amount + _retooling_price)
                             ' Calculate discount amount
                             _discount_summary = pf_round(_discount_amount * _quantity)
 
                             _retail_price_summary = pf_round(_retail_price * _quantity)
 
-                            _retail_net_price_summary = pf_round(_retail_price_summary - _discount_summary, 2)
+                            _retail_net_price_summary = pf_round(_retail_price_summary - _discount_summary + _retooling_price_summary, 2)
 
 
                         ' Setting the discount summary switches the line to amount mode and
@@ -4072,13 +4079,13 @@ Namespace data
                         Case "set_discount_summary"
                             _discount_type = "amount"
                             If _retail_price <> 0 And _quantity <> 0 Then
-                                _retail_net_price_summary = pf_round(_retail_price_summary - _discount_summary, 2)
+                                _retail_net_price_summary = pf_round(_retail_price_summary - _discount_summary + _retooling_price_summary, 2)
 
                                 _discount_amount = pf_round(_discount_summary / _quantity)
 
                                 _discount_percent = pf_round(100 / _retail_price * _discount_amount)
 
-                                _retail_net_price = pf_round(_retail_price - _discount_amount, 2)
+                                _retail_net_price = pf_round(_retail_price - _discount_amount + _retooling_price, 2)
                             Else
                                 _discount_summary = 0
                                 _discount_percent = 0
