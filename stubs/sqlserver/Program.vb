@@ -26,7 +26,12 @@ Module Program
             Return 1
         End Try
         Dim listener As New TcpListener(IPAddress.Loopback, port)
-        listener.Start()
+        Try
+            listener.Start()
+        Catch ex As SocketException
+            Console.Error.WriteLine("sqlserver stand-in: cannot listen on 127.0.0.1," & port & ": " & ex.Message)
+            Return 1
+        End Try
         Console.WriteLine("SQL Server stand-in ready on 127.0.0.1," & port)
         Console.Out.Flush()
         Do
@@ -75,6 +80,7 @@ Friend Class Session
                     Case TdsStream.Batch : Execute(TdsStream.BatchText(m.Data), New List(Of TdsParam), False)
                     Case TdsStream.Rpc : Rpc(m.Data)
                     Case TdsStream.Attention
+                        ' Mono's client sends it only after the reply is complete: acknowledge it.
                         tds.Done(&HFD, &H20, 0, 0)
                         tds.Send(True)
                     Case Else
@@ -177,9 +183,9 @@ Friend Class Session
                 If Program.Trace Then Console.Error.WriteLine("  MariaDB: " & current.Sql)
                 RunStatement(current, params, doneToken)
             Next
-        Catch ex As Exception When TypeOf ex Is MySqlException OrElse TypeOf ex Is TsqlException OrElse TypeOf ex Is OverflowException OrElse
-                TypeOf ex Is FormatException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is NotSupportedException
+        Catch ex As Exception When Not (TypeOf ex Is IOException OrElse TypeOf ex Is SocketException OrElse TypeOf ex Is ObjectDisposedException)
             Dim number = 50000
+            Dim message = ex.Message
             If TypeOf ex Is MySqlException Then
                 Dim my = DirectCast(ex, MySqlException).Number
                 If Not Numbers.TryGetValue(my, number) Then number = 50000 + my
@@ -187,9 +193,12 @@ Friend Class Session
                 number = 8115
             ElseIf TypeOf ex Is TsqlException Then
                 number = 102
+            ElseIf TypeOf ex Is NullReferenceException OrElse TypeOf ex Is ArgumentOutOfRangeException Then
+                number = 102
+                message = "Incorrect syntax: the SQL Server stand-in cannot read this statement."
             End If
             Console.Error.WriteLine("sqlserver stand-in: " & If(Program.Trace, ex.ToString(), ex.Message) & vbLf & "  T-SQL: " & sql & If(current Is Nothing, "", vbLf & "  MariaDB: " & current.Sql))
-            tds.ErrorToken(number, ex.Message)
+            tds.ErrorToken(number, message)
             failed = True
         End Try
         If isRpc Then

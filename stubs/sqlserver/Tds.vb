@@ -486,7 +486,8 @@ Friend Class TdsStream
                 If (r.U8() And 1) <> 0 Then r.Bytes(r.U8() * 2) : r.Bytes(r.U8() * 2) : r.Bytes(r.U16() * 2)
                 Dim data = r.Plp()
                 If data Is Nothing Then Return DBNull.Value
-                Return Encoding.Unicode.GetString(data).TrimStart(ChrW(&HFEFF))
+                ' As on SQL Server, a value of type xml keeps no XML declaration.
+                Return Text.RegularExpressions.Regex.Replace(Encoding.Unicode.GetString(data).TrimStart(ChrW(&HFEFF)), "^\s*<\?xml[^>]*\?>\s*", "")
         End Select
         Throw New NotSupportedException("The SQL Server stand-in does not take parameters of TDS type 0x" & t.ToString("X2") & ".")
     End Function
