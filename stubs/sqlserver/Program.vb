@@ -1,7 +1,6 @@
 ' Stand-in for Microsoft SQL Server: a TDS listener on 127.0.0.1 that runs every statement on a private
 ' MariaDB through MySqlConnector. Settings: SQLSERVER_PORT (default 1433), SQLSERVER_MARIADB (a
 ' MySqlConnector connection string of the MariaDB server), SQLSERVER_TRACE=1 (log each statement).
-Option Strict Off
 
 Imports System.IO
 Imports System.Net

@@ -1,6 +1,5 @@
 ' Stand-in for Microsoft SQL Server: the TDS 7.4 side as Mono's System.Data.SqlClient speaks it
 ' (packets, PRELOGIN/LOGIN7, SQLBatch and RPC requests, result tokens, parameter and column types).
-Option Strict Off
 
 Imports System.IO
 Imports System.Numerics

@@ -1,6 +1,5 @@
 ' Stand-in for Microsoft SQL Server: turns the T-SQL that the project sends into MariaDB SQL
 ' (run with sql_mode MSSQL). Only the forms the project uses are translated; the rest passes as written.
-Option Strict Off
 
 Imports System.Globalization
 Imports System.Text
