@@ -636,7 +636,7 @@ Namespace data
                     lst_condition_items.Add(New cls_item_value With {.item = "id_employee", .value = idEmployee})
                     lst_condition_items.Add(New cls_item_value With {.item = "date", .value = selectedDate})
 
-                    Dim tmp_time_booking As New cls_time_booking
+                    Dim tmp_time_booking As New cls_time_booking(False)
                     cls_database_global.pus_fill_class(Of cls_time_booking)(tmp_time_booking, cls_time_booking.con_Table, lst_selected_items, lst_condition_items, Nothing, Nothing)
                     ' Accepting right after the fill makes the loaded values the baseline, so
                     ' puf_getChangestate does not report a freshly read booking as changed.

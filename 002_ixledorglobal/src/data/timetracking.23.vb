@@ -43,7 +43,8 @@ Partial Class timetracking
                     'Letzer Datensatz
                     .CommandText = "SELECT MAX([Datetime]) FROM tbl_td_timerecords WHERE [Datetime] < @Param1 AND ID_Employee = @Param2"
 
-                    last_timestamp = DateTime.Parse(pusf_check_DBNULL(.ExecuteScalar()).ToString())
+                    ' With no earlier record MAX gives NULL: the earliest SQL Server date is used, where no record is found.
+                    last_timestamp = DateTime.Parse(If(pusf_check_DBNULL(.ExecuteScalar()), SqlTypes.SqlDateTime.MinValue.Value).ToString())
 
                     'aktueller Status
                     .Parameters("@Param1").Value = last_timestamp

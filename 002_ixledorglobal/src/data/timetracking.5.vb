@@ -55,10 +55,10 @@ Partial Public Class timetracking
                 Dim lstholidays = New List(Of cls_regular_holiday)
                 For year As Integer = dateFrom.Year To dateTo.Year
                     ' A year with no stored holidays for this client and location gets the regular
-                    ' holidays of countryState. These are added as returned, without the range
-                    ' check applied to stored holidays below.
+                    ' holidays of countryState. These are added with the same range check as the
+                    ' stored holidays below.
                     If prsf_get_holidaycount_from_db(idClient, idLocation, year) = 0 Then
-                        lstholidays.AddRange(pusf_create_regular_holidays(idClient, idLocation, countryState, year))
+                        lstholidays.AddRange(pusf_create_regular_holidays(idClient, idLocation, countryState, year).FindAll(Function(itm) itm.Holiday_date >= dateFrom AndAlso itm.Holiday_date <= dateTo))
                     Else
                         Dim holidaysOfYear = prsf_get_holidays_from_db(idClient, idLocation, year, 0)
                         For Each itm In holidaysOfYear
@@ -79,8 +79,8 @@ Partial Public Class timetracking
         Public Sub pus_fill(holidaydate As Date)
             Try
                 Dim lstitem_value As New List(Of database.cls_item_value)
-                lstitem_value.Add(New database.cls_item_value With {.item = "holiday_date", .value = _holiday_date})
-                variables.cls_database_global.pus_fill_class(Me, "tbl_sys_holiday")
+                lstitem_value.Add(New database.cls_item_value With {.item = "holiday_date", .value = holidaydate})
+                variables.cls_database_global.pus_fill_class(Me, "tbl_sys_holiday",, lstitem_value)
                 Me.pus_AcceptChanges()
             Catch ex As Exception
                 Throw ex

@@ -103,10 +103,10 @@ Partial Public Class timetracking
                 overtime_decimal += timetracking.pusf_fill_overtime_before_decimal(id_employee, Microsoft.VisualBasic.Year(start_date))
             End If
 
-            ' Whole hours go before the colon and the fractional hour times 60 after it. For 7.5
-            ' hours that is 7 and 60 × 0.5 = 30. Math.Truncate rounds toward zero, so a negative
-            ' balance carries the sign in both parts: -1.5 gives -1 and -30.
-            Return Math.Truncate(overtime_decimal).ToString & ":" & (60 * (overtime_decimal - Math.Truncate(overtime_decimal))).ToString
+            ' Whole hours go before the colon and the fractional hour times 60, in two digits,
+            ' after it. For 7.5 hours that is 7 and 60 × 0.5 = 30. Math.Truncate rounds toward
+            ' zero, so a negative balance carries the sign in both parts: -1.5 gives -1 and -30.
+            Return Math.Truncate(overtime_decimal).ToString & ":" & (60 * (overtime_decimal - Math.Truncate(overtime_decimal))).ToString("00")
         Catch ex As Exception
 
             Return "0:00"
@@ -182,7 +182,7 @@ Partial Public Class timetracking
 
             overtime_before_decimal = pusf_fill_overtime_before_decimal(id_employee, year)
 
-            Dim str_overtime_before As String = Math.Truncate(overtime_before_decimal).ToString & ":" & (60 * (overtime_before_decimal - Math.Truncate(overtime_before_decimal))).ToString
+            Dim str_overtime_before As String = Math.Truncate(overtime_before_decimal).ToString & ":" & (60 * (overtime_before_decimal - Math.Truncate(overtime_before_decimal))).ToString("00")
 
             Return str_overtime_before
         Catch ex As Exception
