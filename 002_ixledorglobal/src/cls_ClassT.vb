@@ -272,6 +272,9 @@ Public Class ClassT
                     If Result = DialogResult.Yes Then
                         If DataType = ListDataType.DataClass Then
                             Conn.SaveClass(DataItem, DataTableName, , , False, False)
+                            ' A stored record counts as saved: no prompt for it until it changes
+                            ' again, and its next save updates it instead of inserting it again.
+                            DataItem.pus_AcceptChanges()
                         ElseIf DataType = ListDataType.DataList Then
                             If _Position = -1 Then
                                 If Not CType(DataBindingSource.Current, T).isNew Then
@@ -295,6 +298,7 @@ Public Class ClassT
                                     Conn.SaveClass(CType(DataBindingSource.Item(_Position), T), DataTableName, , , False, False)
                                 End If
                             End If
+                            CType(DataBindingSource.Item(If(_Position = -1, DataBindingSource.Position, _Position)), T).pus_AcceptChanges()
                         End If
                     ElseIf Result = DialogResult.No Then
                         ' No discards the edits. CancelEdit acts on the current item, then all

@@ -12,17 +12,19 @@ Public Class cls_functions
     <NonSerialized>
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
-    Public Property isNew As Boolean = True
-    Public Property isChanged As Boolean
-    Public Property isSaved As Boolean
+    ' Fields, not properties: SystemLogging.LogChanges compares every property of a record with
+    ' the stored row, and binding lists and grids show properties as columns.
+    Public isNew As Boolean = True
+    Public isChanged As Boolean
+    Public isSaved As Boolean
     ''' <summary>
     ''' Name of the property that the latest setter call reported.
     ''' </summary>
-    Public Property CurrentPropertyname As String
+    Public CurrentPropertyname As String
     ''' <summary>
     ''' Table the object was last filled from.
     ''' </summary>
-    Public Property dataTable As String
+    Public dataTable As String
 
     ''' <summary>
     ''' On a real change the field takes the value, the object counts as changed and PropertyChanged

@@ -17,6 +17,10 @@ Namespace Infragistics.Win.UltraWinEditors
 
     Private _value As Object
 
+    Public Sub New()
+      AddHandler DataBindings.CollectionChanged, AddressOf EmptyValueParse.OnBindingsChanged
+    End Sub
+
     Public Event ValueChanged As EventHandler
 
     Public Property [ReadOnly] As Boolean
@@ -80,6 +84,10 @@ Namespace Infragistics.Win.UltraWinEditors
 
     Public Event CheckedValueChanged As EventHandler
 
+    Public Sub New()
+      AddHandler DataBindings.CollectionChanged, AddressOf EmptyValueParse.OnBindingsChanged
+    End Sub
+
     ''' <summary>
     ''' Setting a value equal to the current one raises no CheckedValueChanged.
     ''' </summary>
@@ -98,5 +106,22 @@ Namespace Infragistics.Win.UltraWinEditors
       RaiseEvent CheckedValueChanged(Me, e)
     End Sub
   End Class
+
+  ''' <summary>
+  ''' Mono's Binding ignores formattingEnabled, shows an empty source value as DBNull and, as the
+  ''' editor then raises its change event, writes that DBNull back, which a String property
+  ''' refuses. .NET writes Nothing there (the DataSourceNullValue of a reference type); each
+  ''' binding of an editor gets a Parse handler that does the same.
+  ''' </summary>
+  Friend Module EmptyValueParse
+    Sub OnBindingsChanged(ByVal sender As Object, ByVal e As System.ComponentModel.CollectionChangeEventArgs)
+      Dim item = TryCast(e.Element, Binding)
+      If e.Action = System.ComponentModel.CollectionChangeAction.Add AndAlso item IsNot Nothing Then AddHandler item.Parse, AddressOf OnParse
+    End Sub
+
+    Private Sub OnParse(ByVal sender As Object, ByVal e As ConvertEventArgs)
+      If IsDBNull(e.Value) AndAlso Not e.DesiredType.IsValueType Then e.Value = Nothing
+    End Sub
+  End Module
 
 End Namespace
