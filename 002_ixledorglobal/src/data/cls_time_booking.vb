@@ -141,10 +141,10 @@ Partial Public Class timetracking
             End Sub
 
             ''' <summary>
-            ''' Types 1 to 5 all write Urlaub from Holiday, and type 6 writes Extrafrei from
-            ''' Overtime. Every case fills its hours from Work_minute, so with several values a
-            ''' later one overwrites Urlaub_stunden. The minute text must be in a form
-            ''' TimeSpan.Parse accepts, or a FormatException is thrown.
+            ''' Types 1, 3, 4 and 5 write Urlaub from Holiday, type 2 writes Krank from Sick and
+            ''' type 6 writes Extrafrei from Overtime, each with its hours from the matching
+            ''' minutes. The minute text must be in a form TimeSpan.Parse accepts, or a
+            ''' FormatException is thrown.
             ''' </summary>
             Private Shared Sub prss_set_personalstamm_worth(ByRef clsPersonalstamm As cls_personalstamm, shiftsheduleWorth As Shiftshedule_Worth)
                 Try
@@ -157,22 +157,22 @@ Partial Public Class timetracking
                                     .Wert_Stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Work_minute).ToString)
                                 Case 1 'Urlaub
                                     .Urlaub = shiftsheduleWorth.Holiday
-                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Work_minute).ToString)
+                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Holiday_minute).ToString)
                                 Case 2 'Krank
-                                    .Urlaub = shiftsheduleWorth.Holiday
-                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Work_minute).ToString)
+                                    .Krank = shiftsheduleWorth.Sick
+                                    .Krank_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Sick_minute).ToString)
                                 Case 3 'Verkürzt
                                     .Urlaub = shiftsheduleWorth.Holiday
-                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Work_minute).ToString)
+                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Holiday_minute).ToString)
                                 Case 4 'Sonstige
                                     .Urlaub = shiftsheduleWorth.Holiday
-                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Work_minute).ToString)
+                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Holiday_minute).ToString)
                                 Case 5 'Bildungsurlaub
                                     .Urlaub = shiftsheduleWorth.Holiday
-                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Work_minute).ToString)
+                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Holiday_minute).ToString)
                                 Case 6 'Überstundenfrei
                                     .Extrafrei = shiftsheduleWorth.Overtime
-                                    .Urlaub_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Work_minute).ToString)
+                                    .Extrafrei_stunden = TimeSpan.Parse(timetracking_functions.pusf_convert_minute_to_timestring(shiftsheduleWorth.Overtime_Minute).ToString)
                                 Case 7
                             End Select
                         Next

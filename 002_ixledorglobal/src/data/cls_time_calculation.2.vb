@@ -308,6 +308,8 @@ Partial Public Class timetracking
                 For Each cls_employee As Shiftshedule_Employee In shiftshedule.List_Shiftshedule_Employee
                     'get the worth and the worktime and calculate the datatimes
                     worth = shiftshedule.puf_Search_Shiftshedule_Worth(cls_employee.id, currentDate)
+                    ' Nothing for an employee who has left by this day; there is no day to calculate.
+                    If worth Is Nothing Then Continue For
                     'get the shiftshedule type from the worth
                     list_shiftshedule_types = timetracking_functions.pusf_get_shiftshedule_worth_from_idString(worth.Value_GUID, True)
                     'sometimes the type is not exists
@@ -315,6 +317,9 @@ Partial Public Class timetracking
                         cls_worktime = cls_worktime.pusf_get_cls_worktime(cls_employee.id, currentDate, list_shiftshedule_types.Item(0).Id)
                     End If
 
+                    ' The stamps of the day are loaded, as the statistics set Work to 0 for a past
+                    ' day without stamps.
+                    worth.cls_timebookings.lst_timerecords = TimeRecords.pusf_fill_timerecords(worth.cls_timebookings.Id, False)
                     ' Statistics are calculated for every employee, whether or not a shift
                     ' schedule type was found.
                     prss_calculate_statistics(worth, cls_worktime, cls_employee, False)

@@ -59,11 +59,12 @@ Partial Public Class timetracking
                     End If
                     Dim worktime As timetracking.cls_worktime = Nothing
                     Dim lst_Values As List(Of system_config.cls_values) = timetracking_functions.pusf_get_shiftshedule_worth_from_idString(cls_shiftworth.Value_GUID, True)
-                    ' The worktime is chosen by the first value's Id; without values, Nothing is
-                    ' passed.
+                    ' The worktime is chosen by the first work value's Id; without any value,
+                    ' Nothing is passed. A day of absence values only gets no worktime, as in
+                    ' Shiftshedule_Worth.pus_set_selected_values.
                     If Not lst_Values Is Nothing AndAlso lst_Values.Count > 0 Then
                         worktime = timetracking.cls_worktime.pusf_get_cls_worktime(cls_shiftworth.Id_employee, cls_shiftworth.Date, lst_Values(0).Id)
-                    Else
+                    ElseIf cls_shiftworth.List_Value_Guid.Count = 0 Then
                         worktime = timetracking.cls_worktime.pusf_get_cls_worktime(cls_shiftworth.Id_employee, cls_shiftworth.Date, Nothing)
                     End If
                     ' ToShortDateString and CDate drop the time of day, so only earlier days are
