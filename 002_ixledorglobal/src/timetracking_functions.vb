@@ -691,9 +691,8 @@ Public Class timetracking_functions
     Public Shared Function pusf_get_current_holiday_planning(idEmployee As Guid) As Decimal
         Try
             ' Remaining holiday is holiday + rest_holiday of the latest row, minus holiday planned
-            ' in later months. The row's own month is excluded here (MONTH > @month), while the
-            ' end-date variants include it (>=). Entries with No_Holiday_Reduction = 1 are not
-            ' deducted, and NULL counts like 0.
+            ' from the row's own month on, as in the end-date variants. Entries with
+            ' No_Holiday_Reduction = 1 are not deducted, and NULL counts like 0.
             Dim sql As String = "
 			DECLARE @id_employee UNIQUEIDENTIFIER; 
 			SET @id_employee = @Param1; 
@@ -709,7 +708,7 @@ Public Class timetracking_functions
 			SET @holiday = (CASE WHEN @holiday IS NULL THEN 0 ELSE @holiday END); 
 
 			DECLARE @used_holiday DECIMAL(18,2); 
-			SET @used_holiday = (SELECT SUM(Holiday) FROM tbl_td_shiftshedule WHERE ID_Employee = @id_employee AND YEAR(Date) >= @year AND MONTH(Date) > @month AND (No_Holiday_Reduction = 0 OR No_Holiday_Reduction IS NULL)); 
+			SET @used_holiday = (SELECT SUM(Holiday) FROM tbl_td_shiftshedule WHERE ID_Employee = @id_employee AND YEAR(Date) >= @year AND MONTH(Date) >= @month AND (No_Holiday_Reduction = 0 OR No_Holiday_Reduction IS NULL)); 
 			SET @used_holiday = (CASE WHEN @used_holiday IS NULL THEN 0 ELSE @used_holiday END); 
 
 			SELECT @holiday - @used_holiday; 

@@ -119,9 +119,9 @@ Partial Public Class timetracking
 
         ''' <summary>
         ''' Folds all rows into one totals row and returns it as a one-item list. Holiday_summary,
-        ''' Summary and Holiday_remaining are added up from the rows rather than recalculated from
-        ''' the totals. With an empty input list the single row holds zeros and no name, because the
-        ''' label is only set inside the loop.
+        ''' Summary and Holiday_remaining are recalculated from the totals by the setters. With an
+        ''' empty input list the single row holds zeros and no name, because the label is only set
+        ''' inside the loop.
         ''' </summary>
         Public Shared Function pusf_load_statistic_holiday_summary(ByVal lst_statistic_holiday As List(Of Statistic_Holiday)) As List(Of Statistic_Holiday)
             Try
@@ -144,8 +144,6 @@ Partial Public Class timetracking
                         .Holiday_claim += item.Holiday_claim
                         .Holiday_remaining += item.Holiday_remaining
                         .Holiday_rest += item.Holiday_rest
-                        .Holiday_summary += item.Holiday_summary
-                        .Summary += item.Summary
                     End With
                 Next
                 Return New List(Of Statistic_Holiday) From {stat_holiday}
@@ -179,8 +177,6 @@ Partial Public Class timetracking
                         .Holiday_claim += item.Holiday_claim
                         .Holiday_remaining += item.Holiday_remaining
                         .Holiday_rest += item.Holiday_rest
-                        .Holiday_summary += item.Holiday_summary
-                        .Summary += item.Summary
                     End With
                 Next
                 Return stat_holiday

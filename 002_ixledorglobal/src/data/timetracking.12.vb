@@ -207,64 +207,50 @@ Namespace data
                                                     ' working-day counts.
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.January += shorttimeObject.Shorttime
-                                                        ' Short-time minutes are added on top of the
-                                                        ' working-day count seeded from workdays_january.
-                                                        shiftstatObj.January_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 2
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.February += shorttimeObject.Shorttime
-                                                        shiftstatObj.February_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 3
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.March += shorttimeObject.Shorttime
-                                                        shiftstatObj.March_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 4
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.April += shorttimeObject.Shorttime
-                                                        shiftstatObj.April_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 5
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.May += shorttimeObject.Shorttime
-                                                        shiftstatObj.May_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 6
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.June += shorttimeObject.Shorttime
-                                                        shiftstatObj.June_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 7
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.July += shorttimeObject.Shorttime
-                                                        shiftstatObj.July_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 8
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.August += shorttimeObject.Shorttime
-                                                        shiftstatObj.August_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 9
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.September += shorttimeObject.Shorttime
-                                                        shiftstatObj.September_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 10
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.October += shorttimeObject.Shorttime
-                                                        shiftstatObj.October_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 11
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.November += shorttimeObject.Shorttime
-                                                        shiftstatObj.November_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                                 Case 12
                                                     If shifttype = cls_shiftshedule_worth_statistics_percent.shifttype.shorttime Then
                                                         shiftstatObj.December += shorttimeObject.Shorttime
-                                                        shiftstatObj.December_workday_count += CDec(shorttimeObject.Shorttime_Minute)
                                                     End If
                                             End Select
 
@@ -297,7 +283,7 @@ Namespace data
                                                     .July + .August + .September + .October + .November + .December
                                             ' This overwrites the total set from workdays_total,
                                             ' so Year_workday_count always equals the sum of the
-                                            ' twelve monthly counts after the minutes were added.
+                                            ' twelve monthly counts.
                                             .Year_workday_count = .January_workday_count + .February_workday_count + .March_workday_count + .April_workday_count + .May_workday_count + .June_workday_count +
                                                                     .July_workday_count + .August_workday_count + .September_workday_count + .October_workday_count + .November_workday_count + .December_workday_count
 

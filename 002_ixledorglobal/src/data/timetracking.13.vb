@@ -197,9 +197,9 @@ Partial Public Class timetracking
                         End If
 
                         ' The month-end balance is the running balance of the last entry in list
-                        ' order. If the employee has no bookings in the month, the list is empty
-                        ' and this index throws, which ends the whole load.
-                        .Lzk_end_of_month_minute = .List_Timerecording_Preview_Day(.List_Timerecording_Preview_Day.Count - 1).Lzk_month_minute
+                        ' order. If the employee has no bookings in the month, it is the
+                        ' carried-over balance in minutes.
+                        .Lzk_end_of_month_minute = If(.List_Timerecording_Preview_Day.Count > 0, .List_Timerecording_Preview_Day(.List_Timerecording_Preview_Day.Count - 1).Lzk_month_minute, .Takeover_lzk_previous_month * 60)
                     End With
                     lst_timerecording_preview.Add(timerecording_preview)
                 Next

@@ -595,13 +595,15 @@ Partial Public Class timetracking
             End Try
         End Function
         ''' <summary>
-        ''' Range variant, not tied to a calendar month. It sets Date_from and Date_to but leaves
-        ''' _month and _year at 0. The two dates are used as given, and nothing here checks that
-        ''' from is not after to.
+        ''' Range variant, not tied to a calendar month. It sets Date_from and Date_to, and _month
+        ''' and _year from the start date. The two dates are used as given, and nothing here checks
+        ''' that from is not after to.
         ''' </summary>
         Public Shared Function pusf_GetPreviewData_All_Date_color(_Date_from As Date, _Date_to As Date, _dsgvo As Boolean, cls_shiftshedule_config As Shiftshedule_Configuration) As cls_shiftshedule_preview_header
             Try
                 Dim cls As New cls_shiftshedule_preview_header
+                cls._month = _Date_from.Month
+                cls._year = _Date_from.Year
                 cls.Date_from = _Date_from
                 cls.Date_to = _Date_to
 

@@ -62,12 +62,13 @@ Partial Public Class timetracking
                                 End If
                             Next
                             ' This runs after the holiday check, so a holiday that falls on a
-                            ' weekend ends up with the weekend colour. Saturday and Sunday both
-                            ' take HtmlColorSaturday. On a weekday that is not a holiday, the
-                            ' colour property is not written at all and keeps its previous value.
+                            ' weekend ends up with the weekend colour. Saturday takes
+                            ' HtmlColorSaturday and Sunday HtmlColorSunday. On a weekday that is
+                            ' not a holiday, the colour property is not written at all and keeps
+                            ' its previous value.
                             Select Case _date.DayOfWeek
                                 Case DayOfWeek.Sunday
-                                    prop_day.SetValue(cls_date_header, cls_shiftshedule_config.HtmlColorSaturday)
+                                    prop_day.SetValue(cls_date_header, cls_shiftshedule_config.HtmlColorSunday)
                                 Case DayOfWeek.Saturday
                                     prop_day.SetValue(cls_date_header, cls_shiftshedule_config.HtmlColorSaturday)
                             End Select

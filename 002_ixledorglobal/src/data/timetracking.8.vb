@@ -10,8 +10,8 @@ Partial Public Class timetracking
     Partial Public Class statistic_sick
 
         ''' <summary>
-        ''' Adds up every monthly sick figure and the Summary column across all rows into one total
-        ''' row labelled "Gesamt: ". Nothing in the input list is changed.
+        ''' Adds up every monthly sick figure across all rows into one total row labelled "Gesamt: ";
+        ''' the month setters keep Summary the sum of the months. Nothing in the input list is changed.
         ''' </summary>
         Public Shared Function pusf_load_statistic_sick_summary(ByVal lst_statistic_sick As List(Of statistic_sick))
             Try
@@ -33,7 +33,6 @@ Partial Public Class timetracking
                         .October += item.October
                         .November += item.November
                         .December += item.December
-                        .Summary += item.Summary
                     End With
                 Next
                 ' Always returns exactly one row, whatever the number of input rows.

@@ -501,14 +501,14 @@ Partial Public Class timetracking
                     Dim confrontation_shiftworth As New Confrontation_Shiftworths
 
                     Dim row_employee_yearworth As New staff.cls_employee_yearworth
-                    row_employee_yearworth = timetracking_functions.pusf_get_yearworth(year, row_employee.id)
+                    row_employee_yearworth = If(timetracking_functions.pusf_get_yearworth(year, row_employee.id), row_employee_yearworth)
 
 
                     With confrontation_shiftworth
                         .Id_employee = row_employee.id
                         ' The department is the shift schedule group current at Now, not in the
-                        ' selected year, so past years show today's group.
-                        .Employee_department = staff.cls_employee_shiftshedulegroup.pusf_get_current_shiftshedulegroup(row_employee.id, Now).Name
+                        ' selected year, so past years show today's group; none without a group.
+                        .Employee_department = staff.cls_employee_shiftshedulegroup.pusf_get_current_shiftshedulegroup(row_employee.id, Now)?.Name
                         ' Unlike in the holiday statistic, the name here carries the employee
                         ' number in parentheses.
                         .Employee_name = row_employee.Name & ", " & row_employee.Firstname & " (" & row_employee.Number & ")"
