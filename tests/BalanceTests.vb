@@ -9,7 +9,7 @@ Imports TT = ixledor.global.data.timetracking
 Friend Module AreaIData
     ''' <summary>INSERT of name/value pairs into table; a later pair overrides an earlier one.</summary>
     <Extension>
-    Sub Row(db As DatabaseFixture, table As String, ParamArray nv As Object())
+    Sub InsertRow(db As DatabaseFixture, table As String, ParamArray nv As Object())
         Dim row As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         For i = 0 To nv.Length - 1 Step 2
             row(CStr(nv(i))) = nv(i + 1)
@@ -20,7 +20,7 @@ Friend Module AreaIData
 
     ''' <summary>An active employee flagged for every statistic; 28 days of holiday, 8 hours a day.</summary>
     <Extension>
-    Function Employee(db As DatabaseFixture, name As String, ParamArray extra As Object()) As Guid
+    Function StoreEmployee(db As DatabaseFixture, name As String, ParamArray extra As Object()) As Guid
         Dim id = Guid.NewGuid
         Dim nv As New List(Of Object) From {"id", id, "Number", New Random().Next(10000, 99999), "Name", name, "Firstname", "Eva",
             "Entry_date", #1/1/2000#, "Inactive", False, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location,
@@ -28,18 +28,18 @@ Friend Module AreaIData
         For Each flag In {"vacacion_year", "vacacion_percent_holidayclaim", "sick_year", "overtime", "confrontation", "lzk", "timebooking_overview"}
             nv.AddRange({"Statistic_" & flag, True})
         Next
-        db.Row("tbl_md_employee", nv.Concat(extra).ToArray)
+        db.InsertRow("tbl_md_employee", nv.Concat(extra).ToArray)
         Return id
     End Function
 
     ''' <summary>A shift-plan day of an employee (values in days, No_Holiday_Reduction 0 as saved).</summary>
     <Extension>
-    Sub Shift(db As DatabaseFixture, emp As Guid, day As Date, ParamArray values As Object())
-        db.Row("tbl_td_shiftshedule", {"Id", Guid.NewGuid, "Id_employee", emp, "Date", day, "No_Holiday_Reduction", False}.Concat(values).ToArray)
+    Sub StoreShift(db As DatabaseFixture, emp As Guid, day As Date, ParamArray values As Object())
+        db.InsertRow("tbl_td_shiftshedule", {"Id", Guid.NewGuid, "Id_employee", emp, "Date", day, "No_Holiday_Reduction", False}.Concat(values).ToArray)
     End Sub
 
     <Extension>
-    Sub Booking(db As DatabaseFixture, emp As Guid, day As Date, ParamArray values As Object())
+    Sub StoreBooking(db As DatabaseFixture, emp As Guid, day As Date, ParamArray values As Object())
         Dim nv As New List(Of Object) From {"Id", Guid.NewGuid, "Id_employee", emp, "Date", day}
         For i = 0 To values.Length - 1 Step 2
             ' Times are given in minutes and stored with their hours, as the calculation stores them.
@@ -57,21 +57,21 @@ Friend Module AreaIData
                     nv.AddRange({name, v})
             End Select
         Next
-        db.Row("tbl_td_time_bookings", nv.ToArray)
+        db.InsertRow("tbl_td_time_bookings", nv.ToArray)
     End Sub
 
     <Extension>
-    Sub YearWorth(db As DatabaseFixture, emp As Guid, year As Integer, month As Integer, holiday As Decimal, rest As Decimal, lzk As Decimal)
-        db.Row("tbl_md_employee_yearworth", "Id", Guid.NewGuid, "Id_employee", emp, "Year", year, "Month", month, "Holiday", holiday, "Rest_holiday", rest, "Lzk", lzk)
+    Sub StoreYearWorth(db As DatabaseFixture, emp As Guid, year As Integer, month As Integer, holiday As Decimal, rest As Decimal, lzk As Decimal)
+        db.InsertRow("tbl_md_employee_yearworth", "Id", Guid.NewGuid, "Id_employee", emp, "Year", year, "Month", month, "Holiday", holiday, "Rest_holiday", rest, "Lzk", lzk)
     End Sub
 
     ''' <summary>An overtime row: type 0 manual, 1 booked, 2 payout.</summary>
     <Extension>
-    Sub Overtime(db As DatabaseFixture, emp As Guid, day As Date, type As Integer, worth As Decimal, Optional locked As Boolean = False)
-        db.Row("tbl_td_overtime", "ID", Guid.NewGuid, "ID_Employee", emp, "Bookingdate", day, "Bookingtype", type, "Bookingworth", worth, "Locked", locked)
+    Sub StoreOvertime(db As DatabaseFixture, emp As Guid, day As Date, type As Integer, worth As Decimal, Optional locked As Boolean = False)
+        db.InsertRow("tbl_td_overtime", "ID", Guid.NewGuid, "ID_Employee", emp, "Bookingdate", day, "Bookingtype", type, "Bookingworth", worth, "Locked", locked)
     End Sub
 
-    Function Config(Optional autobooking As Boolean = False) As TT.cls_timecalculation_configuration
+    Function TimecalculationConfig(Optional autobooking As Boolean = False) As TT.cls_timecalculation_configuration
         Return New TT.cls_timecalculation_configuration With {.Autobooking_overtime = autobooking}
     End Function
 End Module
@@ -93,8 +93,8 @@ Public Class BalanceTests
     Public Sub I2_shift_values_from_id_string()
         Dim type = "I2_" & Guid.NewGuid.ToString("N")
         Dim early = Guid.NewGuid, leave = Guid.NewGuid
-        db.Row("tbl_sys_values", "Id", early, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", type, "Name", "Früh", "Rating", 2D, "Shiftshedule_Type", 0)
-        db.Row("tbl_sys_values", "Id", leave, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", type, "Name", "Urlaub", "Rating", 1D, "Shiftshedule_Type", 1)
+        db.InsertRow("tbl_sys_values", "Id", early, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", type, "Name", "Früh", "Rating", 2D, "Shiftshedule_Type", 0)
+        db.InsertRow("tbl_sys_values", "Id", leave, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", type, "Name", "Urlaub", "Rating", 1D, "Shiftshedule_Type", 1)
         Dim ids = early.ToString & ";" & leave.ToString
         Assert.Equal({"Früh", "Urlaub"}, TF.pusf_get_shiftshedule_worth_from_idString(ids, False).Select(Function(v) v.Name))
         Assert.Equal({"Früh"}, TF.pusf_get_shiftshedule_worth_from_idString(ids, True).Select(Function(v) v.Name))
@@ -107,32 +107,32 @@ Public Class BalanceTests
 
     <Fact>
     Public Sub I3_overtime_balance()
-        Dim e = db.Employee("I3")
-        db.YearWorth(e, 2018, 1, 0, 0, 50)
-        db.YearWorth(e, 2019, 1, 28, 0, 10)
-        db.Overtime(e, #3/10/2019#, 1, 5)
-        db.Overtime(e, #5/10/2019#, 2, 2)
-        db.Overtime(e, #5/11/2019#, 1, 100, locked:=True)
-        db.Overtime(e, #8/10/2019#, 0, 7)
-        db.Overtime(e, #8/10/2018#, 1, 9)
-        db.Shift(e, #3/12/2019#, "Overtime_Minute", 90)
+        Dim e = db.StoreEmployee("I3")
+        db.StoreYearWorth(e, 2018, 1, 0, 0, 50)
+        db.StoreYearWorth(e, 2019, 1, 28, 0, 10)
+        db.StoreOvertime(e, #3/10/2019#, 1, 5)
+        db.StoreOvertime(e, #5/10/2019#, 2, 2)
+        db.StoreOvertime(e, #5/11/2019#, 1, 100, locked:=True)
+        db.StoreOvertime(e, #8/10/2019#, 0, 7)
+        db.StoreOvertime(e, #8/10/2018#, 1, 9)
+        db.StoreShift(e, #3/12/2019#, "Overtime_Minute", 90)
         ' 10 + 5 + 7 - 2; up to 30 June 10 + 5 - 2, less 90 shift minutes when they are booked automatically.
         Assert.Equal(20D, TF.pusf_get_current_overtime_planning(e))
-        Assert.Equal(13D, TF.pusf_get_current_overtime_to_enddate(e, #6/30/2019#, Config()))
-        Assert.Equal(11.5D, TF.pusf_get_current_overtime_to_enddate(e, #6/30/2019#, Config(True)))
+        Assert.Equal(13D, TF.pusf_get_current_overtime_to_enddate(e, #6/30/2019#, TimecalculationConfig()))
+        Assert.Equal(11.5D, TF.pusf_get_current_overtime_to_enddate(e, #6/30/2019#, TimecalculationConfig(True)))
         Assert.Equal(10D, TF.pusf_get_current_overtime_to_enddate(e, 2019))
         Assert.Equal(0D, TF.pusf_get_current_overtime_planning(Guid.NewGuid))
     End Sub
 
     <Fact>
     Public Sub I4_holiday_balance_claim_and_count()
-        Dim e = db.Employee("I4")
-        db.YearWorth(e, 2019, 1, 28, 5, 0)
-        db.Shift(e, #1/15/2019#, "Holiday", 1D)
-        db.Shift(e, #3/11/2019#, "Holiday", 1D)
-        db.Shift(e, #3/12/2019#, "Holiday", 0.5D)
-        db.Shift(e, #3/13/2019#, "Holiday", 1D, "No_Holiday_Reduction", True)
-        db.Shift(e, #5/6/2019#, "Holiday", 2D)
+        Dim e = db.StoreEmployee("I4")
+        db.StoreYearWorth(e, 2019, 1, 28, 5, 0)
+        db.StoreShift(e, #1/15/2019#, "Holiday", 1D)
+        db.StoreShift(e, #3/11/2019#, "Holiday", 1D)
+        db.StoreShift(e, #3/12/2019#, "Holiday", 0.5D)
+        db.StoreShift(e, #3/13/2019#, "Holiday", 1D, "No_Holiday_Reduction", True)
+        db.StoreShift(e, #5/6/2019#, "Holiday", 2D)
         ' 33 days for 2019; taken: January 1, March 1.5 (one day does not reduce), May 2.
         Assert.Equal(28.5D, TF.pusf_get_current_holiday_planning(e))
         Assert.Equal(30.5D, TF.pusf_get_current_holiday_to_enddate(e, #3/31/2019#))
@@ -147,12 +147,12 @@ Public Class BalanceTests
 
     <Fact>
     Public Sub I5_sick_count()
-        Dim e = db.Employee("I5")
-        db.Shift(e, #2/5/2019#, "Sick", 1D)
-        db.Booking(e, #2/5/2019#, "Sick", 480, "Worktime_summary", 480)
-        db.Shift(e, #2/6/2019#, "Sick", 1D)
-        db.Booking(e, #2/6/2019#, "Sick", 240, "Worktime_summary", 480)
-        db.Shift(e, #3/1/2019#, "Sick", 1D)
+        Dim e = db.StoreEmployee("I5")
+        db.StoreShift(e, #2/5/2019#, "Sick", 1D)
+        db.StoreBooking(e, #2/5/2019#, "Sick", 480, "Worktime_summary", 480)
+        db.StoreShift(e, #2/6/2019#, "Sick", 1D)
+        db.StoreBooking(e, #2/6/2019#, "Sick", 240, "Worktime_summary", 480)
+        db.StoreShift(e, #3/1/2019#, "Sick", 1D)
         ' Past days count the booked share of the day; a day without booking does not count in the
         ' yearly figure, the date range counts planned days.
         Assert.Equal(1.5D, TF.pusf_get_sick_count(2019, e))
@@ -162,15 +162,15 @@ Public Class BalanceTests
 
     <Fact>
     Public Sub I6_year_rollover_carries_rest_holiday_and_overtime()
-        Dim e = db.Employee("I6a")
-        Dim fresh = db.Employee("I6b")
+        Dim e = db.StoreEmployee("I6a")
+        Dim fresh = db.StoreEmployee("I6b")
         Try
-            db.YearWorth(e, 1990, 1, 30, 5, 10)
-            db.Shift(e, #3/5/1990#, "Holiday", 1D)
-            db.Shift(e, #7/9/1990#, "Holiday", 1.5D)
-            db.Overtime(e, #4/2/1990#, 1, 6)
-            db.Overtime(e, #9/3/1990#, 2, 2)
-            db.Overtime(e, #9/4/1990#, 1, 100, locked:=True)
+            db.StoreYearWorth(e, 1990, 1, 30, 5, 10)
+            db.StoreShift(e, #3/5/1990#, "Holiday", 1D)
+            db.StoreShift(e, #7/9/1990#, "Holiday", 1.5D)
+            db.StoreOvertime(e, #4/2/1990#, 1, 6)
+            db.StoreOvertime(e, #9/3/1990#, 2, 2)
+            db.StoreOvertime(e, #9/4/1990#, 1, 100, locked:=True)
             TF.puss_set_employee_yearworth(1990)
             Dim next_year = TF.pusf_get_yearworth(1991, e)
             Assert.Equal({1, 28D, 32.5D, 14D}, {CDec(next_year.Month), next_year.Holiday, next_year.Rest_holiday, next_year.Lzk})
@@ -184,9 +184,9 @@ Public Class BalanceTests
 
     <Fact>
     Public Sub I7_year_values_row_of_the_latest_month()
-        Dim e = db.Employee("I7")
-        db.YearWorth(e, 2019, 1, 28, 5, 10)
-        db.YearWorth(e, 2019, 7, 28, 3, 12)
+        Dim e = db.StoreEmployee("I7")
+        db.StoreYearWorth(e, 2019, 1, 28, 5, 10)
+        db.StoreYearWorth(e, 2019, 7, 28, 3, 12)
         Dim yw = TF.pusf_get_yearworth(2019, e)
         Assert.Equal({7, 28D, 3D, 12D}, {CDec(yw.Month), yw.Holiday, yw.Rest_holiday, yw.Lzk})
         Assert.Null(TF.pusf_get_yearworth(2018, e))
@@ -194,13 +194,13 @@ Public Class BalanceTests
 
     <Fact>
     Public Sub I8_lzk_statement_and_quarterly_interest()
-        Dim e = db.Employee("I8")
-        db.YearWorth(e, 2019, 1, 28, 0, 10)
-        db.Shift(e, #3/4/2019#, "Work", 1D)
-        db.Booking(e, #3/4/2019#, "Work", 540, "Target_Time", 480, "Work_overtime", 90, "Worktime_summary", 480)
-        db.Overtime(e, #3/15/2019#, 0, 2)
-        db.Overtime(e, #3/20/2019#, 2, 3)
-        Dim lzk = TT.LZK_Week.pusf_get_lzk_week_employee(e, 2019, Config())
+        Dim e = db.StoreEmployee("I8")
+        db.StoreYearWorth(e, 2019, 1, 28, 0, 10)
+        db.StoreShift(e, #3/4/2019#, "Work", 1D)
+        db.StoreBooking(e, #3/4/2019#, "Work", 540, "Target_Time", 480, "Work_overtime", 90, "Worktime_summary", 480)
+        db.StoreOvertime(e, #3/15/2019#, 0, 2)
+        db.StoreOvertime(e, #3/20/2019#, 2, 3)
+        Dim lzk = TT.LZK_Week.pusf_get_lzk_week_employee(e, 2019, TimecalculationConfig())
         Assert.Equal(10D, lzk.Lzk_previous_year)
         Dim week10 = lzk.lst_lzk_week.Single(Function(w) w.Calendar_week = 10)
         Assert.Equal({9D, 9D, 1.5D, 8D}, {week10.Monday, week10.Hour_week, week10.Lzk_week, week10.Week_duty_time})
@@ -211,8 +211,8 @@ Public Class BalanceTests
         Assert.True(march.Quarter)
         ' March: 1.5 hours overtime, 2 entered by hand, 3 paid out: balance 10.5, a tenth as interest.
         Assert.Equal({9D, 1.5D, -1D, 10.5D, 1.05D}, {march.Hour_month, march.Lzk_month, march.Ue_month, march.Lzk_time_summary, march.Quarterly_interest})
-        Dim interest = TT.LZK_Interest.pusf_fill_list_lzk_interest(1, 2019, Config()).Single(Function(i) i.Id_employee = e)
+        Dim interest = TT.LZK_Interest.pusf_fill_list_lzk_interest(1, 2019, TimecalculationConfig()).Single(Function(i) i.Id_employee = e)
         Assert.Equal({1.05D, 1.1D}, {interest.Interest, interest.Interest_roundet})
-        Assert.Equal(10D, TT.LZK_Week.pusf_fill_lzk_week_list(2019, Config()).Single(Function(l) l.Id_employee = e).Lzk_previous_year)
+        Assert.Equal(10D, TT.LZK_Week.pusf_fill_lzk_week_list(2019, TimecalculationConfig()).Single(Function(l) l.Id_employee = e).Lzk_previous_year)
     End Sub
 End Class

@@ -22,32 +22,32 @@ Public Class StatisticsTests
     ''' entered by hand in January; short time 1 day in March.
     ''' </summary>
     Private Function Staff(tag As String) As (a As Guid, b As Guid)
-        Dim a = db.Employee(tag & "A"), b = db.Employee(tag & "B")
-        db.YearWorth(a, 2017, 1, 12, 0, 0)
-        db.Shift(a, #6/6/2017#, "Holiday", 1D)
-        db.Shift(a, #6/7/2017#, "Holiday", 1D)
-        db.YearWorth(a, 2018, 1, 28, 10, 10)
-        db.Shift(a, #3/5/2018#, "Holiday", 1D)
-        db.Shift(a, #3/6/2018#, "Holiday", 0.5D)
-        db.Shift(a, #8/1/2018#, "Holiday", 2D)
+        Dim a = db.StoreEmployee(tag & "A"), b = db.StoreEmployee(tag & "B")
+        db.StoreYearWorth(a, 2017, 1, 12, 0, 0)
+        db.StoreShift(a, #6/6/2017#, "Holiday", 1D)
+        db.StoreShift(a, #6/7/2017#, "Holiday", 1D)
+        db.StoreYearWorth(a, 2018, 1, 28, 10, 10)
+        db.StoreShift(a, #3/5/2018#, "Holiday", 1D)
+        db.StoreShift(a, #3/6/2018#, "Holiday", 0.5D)
+        db.StoreShift(a, #8/1/2018#, "Holiday", 2D)
         For Each d In {#2/5/2018#, #2/6/2018#}
-            db.Shift(a, d, "Sick", 1D)
-            db.Booking(a, d, "Sick", If(d.Day = 5, 480, 240), "Worktime_summary", 480)
+            db.StoreShift(a, d, "Sick", 1D)
+            db.StoreBooking(a, d, "Sick", If(d.Day = 5, 480, 240), "Worktime_summary", 480)
         Next
-        db.Shift(a, #2/12/2018#, "Work", 1D)
-        db.Booking(a, #2/12/2018#, "Work", 540, "Work_overtime", 90, "Target_Time", 480, "Worktime_summary", 480)
-        db.Overtime(a, #2/12/2018#, 1, 1.5D)
-        db.Overtime(a, #3/20/2018#, 2, 3)
-        db.Overtime(a, #4/10/2018#, 0, 2)
-        db.Shift(a, #2/13/2018#, "Shorttime", 0.5D, "Shorttime_Minute", 240)
-        db.Shift(a, #2/14/2018#, "Shorttime", 1D, "Shorttime_Minute", 480)
-        db.YearWorth(b, 2018, 1, 30, 0, -2)
-        db.Shift(b, #2/1/2018#, "Holiday", 1D)
-        db.Shift(b, #2/2/2018#, "Holiday", 1D)
-        db.Shift(b, #2/7/2018#, "Sick", 1D)
-        db.Booking(b, #2/7/2018#, "Sick", 480, "Worktime_summary", 480)
-        db.Overtime(b, #1/10/2018#, 0, 1.5D)
-        db.Shift(b, #3/1/2018#, "Shorttime", 1D, "Shorttime_Minute", 480)
+        db.StoreShift(a, #2/12/2018#, "Work", 1D)
+        db.StoreBooking(a, #2/12/2018#, "Work", 540, "Work_overtime", 90, "Target_Time", 480, "Worktime_summary", 480)
+        db.StoreOvertime(a, #2/12/2018#, 1, 1.5D)
+        db.StoreOvertime(a, #3/20/2018#, 2, 3)
+        db.StoreOvertime(a, #4/10/2018#, 0, 2)
+        db.StoreShift(a, #2/13/2018#, "Shorttime", 0.5D, "Shorttime_Minute", 240)
+        db.StoreShift(a, #2/14/2018#, "Shorttime", 1D, "Shorttime_Minute", 480)
+        db.StoreYearWorth(b, 2018, 1, 30, 0, -2)
+        db.StoreShift(b, #2/1/2018#, "Holiday", 1D)
+        db.StoreShift(b, #2/2/2018#, "Holiday", 1D)
+        db.StoreShift(b, #2/7/2018#, "Sick", 1D)
+        db.StoreBooking(b, #2/7/2018#, "Sick", 480, "Worktime_summary", 480)
+        db.StoreOvertime(b, #1/10/2018#, 0, 1.5D)
+        db.StoreShift(b, #3/1/2018#, "Shorttime", 1D, "Shorttime_Minute", 480)
         Return (a, b)
     End Function
 
@@ -58,7 +58,7 @@ Public Class StatisticsTests
     <Fact>
     Public Sub I9_vacation_statistic_with_summaries()
         Dim s = Staff("I9")
-        db.Shift(s.a, #3/7/2018#, "Holiday", 1D, "No_Holiday_Reduction", True)
+        db.StoreShift(s.a, #3/7/2018#, "Holiday", 1D, "No_Holiday_Reduction", True)
         Dim rows = Two(TT.Statistic_Holiday.pusf_load_statistics_holiday(2018, Guid.Empty), Function(r) r.Id_Employee, s)
         Dim a = rows(0), b = rows(1)
         Assert.Equal({1.5D, 2D, 28D, 10D, 38D, 3.5D, 34.5D}, {a.March, a.August, a.Holiday_claim, a.Holiday_rest, a.Holiday_summary, a.Summary, a.Holiday_remaining})
@@ -71,10 +71,10 @@ Public Class StatisticsTests
 
     <Fact>
     Public Sub I9_vacation_statistic_by_employee_and_report()
-        Dim s = (a:=db.Employee("I9rA"), b:=db.Employee("I9rB"))
+        Dim s = (a:=db.StoreEmployee("I9rA"), b:=db.StoreEmployee("I9rB"))
         Dim report = Guid.NewGuid
-        db.Row("tbl_md_employee_reports", "id_employee", s.b, "id_report", report)
-        Dim left = db.Employee("I9x", "Exit_date", #12/31/2017#)
+        db.InsertRow("tbl_md_employee_reports", "id_employee", s.b, "id_report", report)
+        Dim left = db.StoreEmployee("I9x", "Exit_date", #12/31/2017#)
         Assert.Equal({s.a}, TT.Statistic_Holiday.pusf_load_statistics_holiday(2018, s.a).Select(Function(r) r.Id_Employee))
         Assert.Equal({s.b}, TT.Statistic_Holiday.pusf_load_statistics_holiday(2018, True, report).Select(Function(r) r.Id_Employee))
         Dim all = TT.Statistic_Holiday.pusf_load_statistics_holiday(2018).Select(Function(r) r.Id_Employee).ToList
@@ -100,8 +100,8 @@ Public Class StatisticsTests
     Public Sub I11_overtime_statistic_both_ways_with_summary()
         Dim s = Staff("I11")
         ' Month-end balances: A 10, 11.5, 8.5, then 10.5; B -2 at the start, -0.5 from January on.
-        Dim rows = Two(TT.cls_statistic_overtime.pusf_fill_statistic_overtime(DatabaseFixture.id_client, DatabaseFixture.id_location, 2018, Guid.Empty, Config()), Function(r) r.Id_employee, s)
-        Dim rows2 = Two(TT.cls_statistic_overtime.pusf_fill_statistic_overtime2(DatabaseFixture.id_client, DatabaseFixture.id_location, 2018, Guid.Empty, Config(), _overtime:=True), Function(r) r.Id_employee, s)
+        Dim rows = Two(TT.cls_statistic_overtime.pusf_fill_statistic_overtime(DatabaseFixture.id_client, DatabaseFixture.id_location, 2018, Guid.Empty, TimecalculationConfig()), Function(r) r.Id_employee, s)
+        Dim rows2 = Two(TT.cls_statistic_overtime.pusf_fill_statistic_overtime2(DatabaseFixture.id_client, DatabaseFixture.id_location, 2018, Guid.Empty, TimecalculationConfig(), _overtime:=True), Function(r) r.Id_employee, s)
         For Each r In {rows, rows2}
             Assert.Equal({10D, 10D, 11.5D, 8.5D, 10.5D, 10.5D, 1.5D, -3D}, {r(0).Start_of_year, r(0).January, r(0).February, r(0).March, r(0).April, r(0).December, r(0).February_change, r(0).March_change})
             Assert.Equal({-2D, -0.5D, 1.5D, -0.5D}, {r(1).Start_of_year, r(1).January, r(1).January_change, r(1).December})
@@ -110,7 +110,7 @@ Public Class StatisticsTests
             Next
         Next
         ' Without the hand entries and payouts, only the booked overtime changes the balance.
-        Dim plain = TT.cls_statistic_overtime.pusf_fill_statistic_overtime2(DatabaseFixture.id_client, DatabaseFixture.id_location, 2018, s.a, Config())
+        Dim plain = TT.cls_statistic_overtime.pusf_fill_statistic_overtime2(DatabaseFixture.id_client, DatabaseFixture.id_location, 2018, s.a, TimecalculationConfig())
         Assert.Equal({11.5D, 11.5D}, {plain.Single.February, plain.Single.December})
     End Sub
 
@@ -118,8 +118,8 @@ Public Class StatisticsTests
     Public Sub I12_year_comparison()
         Dim s = Staff("I12")
         db.Sql("UPDATE tbl_md_employee_yearworth SET lzk2 = 3 WHERE id_employee = @p0", s.a)
-        db.Row("tbl_td_employee_lzk", "Id", Guid.NewGuid, "IdEmployee", s.a, "DateTime", #5/2/2018#, "TimeBooking", 4D)
-        Dim rows = Two(TT.cls_statistic_comparison.pusf_fill_statistic_comparison(DatabaseFixture.id_client, DatabaseFixture.id_location, #6/15/2018 10:00#, 2018, Guid.Empty, Config()), Function(r) r.Id_employee, s)
+        db.InsertRow("tbl_td_employee_lzk", "Id", Guid.NewGuid, "IdEmployee", s.a, "DateTime", #5/2/2018#, "TimeBooking", 4D)
+        Dim rows = Two(TT.cls_statistic_comparison.pusf_fill_statistic_comparison(DatabaseFixture.id_client, DatabaseFixture.id_location, #6/15/2018 10:00#, 2018, Guid.Empty, TimecalculationConfig()), Function(r) r.Id_employee, s)
         Dim a = rows(0), b = rows(1)
         ' As of 15 June: 1.5 days taken, 2 planned; overtime 1.5 booked + 2 by hand - 3 paid out.
         Assert.Equal({1.5D, 2D, 28D, 10D, 10D, 3D, 0.5D, 4D, 1.5D}, {a.year_taken_holiday, a.year_planned_holiday, a.year_holiday_claim, a.year_remaining_holiday,
@@ -181,10 +181,10 @@ Public Class StatisticsTests
     Public Sub I17_confrontation_of_holiday_overtime_and_sick()
         Dim s = Staff("I17")
         Dim group = Guid.NewGuid
-        db.Row("tbl_sys_values", "Id", group, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", "I17", "Name", "Montage")
-        db.Row("tbl_md_employee_shiftshedulegroup", "Id", Guid.NewGuid, "Id_employee", s.a, "Id_group", group, "Change_date", #1/1/2017#)
-        Dim c = db.Employee("I17C")
-        Dim all = TT.Confrontation_Shiftworths.pusf_Fill_List_Confrontation_Shiftworths(2018, Guid.Empty, Config())
+        db.InsertRow("tbl_sys_values", "Id", group, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", "I17", "Name", "Montage")
+        db.InsertRow("tbl_md_employee_shiftshedulegroup", "Id", Guid.NewGuid, "Id_employee", s.a, "Id_group", group, "Change_date", #1/1/2017#)
+        Dim c = db.StoreEmployee("I17C")
+        Dim all = TT.Confrontation_Shiftworths.pusf_Fill_List_Confrontation_Shiftworths(2018, Guid.Empty, TimecalculationConfig())
         Dim rows = Two(all, Function(r) r.Id_employee, s)
         Dim a = rows(0), b = rows(1)
         ' C has no year values for 2018: no claim, nothing taken.
@@ -201,7 +201,7 @@ Public Class StatisticsTests
     ''' <summary>A shift value of the client: type 0 work, 1 absence.</summary>
     Private Function Value(name As String, worth As String, color As String, Optional type As Integer = 0) As Guid
         Dim id = Guid.NewGuid
-        db.Row("tbl_sys_values", "Id", id, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", "Schicht",
+        db.InsertRow("tbl_sys_values", "Id", id, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", "Schicht",
                "Name", name, "Worth", worth, "Worth2", "X", "Color", color, "Shiftshedule_Type", type)
         Return id
     End Function
@@ -209,15 +209,15 @@ Public Class StatisticsTests
     <Fact>
     Public Sub I18_monthly_time_recording_preview()
         ' February 2016: 21 workdays of 8 hours on shift worktime; 2.5 hours carried from January.
-        Dim a = db.Employee("I18A"), b = db.Employee("I18B")
-        db.Row("tbl_md_worktime_configuration", "Id", Guid.NewGuid, "Id_owner", a, "Worktime_shift", True)
-        db.Row("tbl_SD_LZK_Monat", "ID", Guid.NewGuid, "ID_tbl_SD_Mitarbeiter", a, "Jahr", 2016, "Monat", 1, "LZK_Gesamt", 2.5D)
-        db.Shift(a, #2/1/2016#, "Work", 1D, "Value_GUID", Value("Früh", "F", "#FF0000").ToString)
-        db.Booking(a, #2/1/2016#, "Work", 510, "Worktime_summary", 480, "Start", New TimeSpan(7, 0, 0), "End", New TimeSpan(15, 45, 0), "Pause", 15)
-        db.Shift(a, #2/2/2016#, "Sick", 1D)
-        db.Booking(a, #2/2/2016#, "Sick", 480, "Worktime_summary", 480)
-        db.Shift(b, #2/10/2016#, "Work", 1D)
-        db.Row("tbl_SD_LZK_Monat", "ID", Guid.NewGuid, "ID_tbl_SD_Mitarbeiter", b, "Jahr", 2016, "Monat", 1, "LZK_Gesamt", 1.5D)
+        Dim a = db.StoreEmployee("I18A"), b = db.StoreEmployee("I18B")
+        db.InsertRow("tbl_md_worktime_configuration", "Id", Guid.NewGuid, "Id_owner", a, "Worktime_shift", True)
+        db.InsertRow("tbl_SD_LZK_Monat", "ID", Guid.NewGuid, "ID_tbl_SD_Mitarbeiter", a, "Jahr", 2016, "Monat", 1, "LZK_Gesamt", 2.5D)
+        db.StoreShift(a, #2/1/2016#, "Work", 1D, "Value_GUID", Value("Früh", "F", "#FF0000").ToString)
+        db.StoreBooking(a, #2/1/2016#, "Work", 510, "Worktime_summary", 480, "Start", New TimeSpan(7, 0, 0), "End", New TimeSpan(15, 45, 0), "Pause", 15)
+        db.StoreShift(a, #2/2/2016#, "Sick", 1D)
+        db.StoreBooking(a, #2/2/2016#, "Sick", 480, "Worktime_summary", 480)
+        db.StoreShift(b, #2/10/2016#, "Work", 1D)
+        db.InsertRow("tbl_SD_LZK_Monat", "ID", Guid.NewGuid, "ID_tbl_SD_Mitarbeiter", b, "Jahr", 2016, "Monat", 1, "LZK_Gesamt", 1.5D)
         Dim rows = Two(TT.cls_timerecording_preview.pusf_load_timerecording_preview(2, 2016), Function(r) r.ID_Employee, (a, b))
         Dim p = rows(0)
         Assert.Equal({"Februar", "I18A Eva"}, {p.Month, p.Employee_name})
@@ -242,17 +242,17 @@ Public Class StatisticsTests
     <Fact>
     Public Sub I19_shift_plan_preview_grids()
         ' May 2015: 1 May is a Friday and a public holiday in Bavaria.
-        Dim a = db.Employee("I19A"), b = db.Employee("I19B")
+        Dim a = db.StoreEmployee("I19A"), b = db.StoreEmployee("I19B")
         Dim early = Value("Früh", "F", "#FF0000"), late = Value("Spät", "S", "#00FF00")
         Dim group = Guid.NewGuid
-        db.Row("tbl_sys_values", "Id", group, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", "Gruppe", "Worth", "Montage", "Number_worth", 2)
-        db.Row("tbl_md_employee_shiftshedulegroup", "Id", Guid.NewGuid, "Id_employee", a, "Id_group", group, "Change_date", #1/1/2015#)
-        db.YearWorth(a, 2015, 1, 30, 0, 0)
-        db.Shift(a, #5/4/2015#, "Work", 1D, "Value_GUID", early.ToString)
-        db.Shift(a, #5/5/2015#, "Work", 1D, "Value_GUID", late.ToString)
-        db.Shift(a, #5/6/2015#, "Work", 1D, "Value_GUID", early.ToString & ";" & late.ToString)
-        db.Shift(a, #5/7/2015#, "Holiday", 1D, "Value_GUID", Value("Urlaub", "U", "#0000FF", 1).ToString)
-        db.Shift(b, #5/4/2015#, "Work", 1D, "Value_GUID", late.ToString)
+        db.InsertRow("tbl_sys_values", "Id", group, "Id_client", DatabaseFixture.id_client, "Id_location", DatabaseFixture.id_location, "Type", "Gruppe", "Worth", "Montage", "Number_worth", 2)
+        db.InsertRow("tbl_md_employee_shiftshedulegroup", "Id", Guid.NewGuid, "Id_employee", a, "Id_group", group, "Change_date", #1/1/2015#)
+        db.StoreYearWorth(a, 2015, 1, 30, 0, 0)
+        db.StoreShift(a, #5/4/2015#, "Work", 1D, "Value_GUID", early.ToString)
+        db.StoreShift(a, #5/5/2015#, "Work", 1D, "Value_GUID", late.ToString)
+        db.StoreShift(a, #5/6/2015#, "Work", 1D, "Value_GUID", early.ToString & ";" & late.ToString)
+        db.StoreShift(a, #5/7/2015#, "Holiday", 1D, "Value_GUID", Value("Urlaub", "U", "#0000FF", 1).ToString)
+        db.StoreShift(b, #5/4/2015#, "Work", 1D, "Value_GUID", late.ToString)
         Dim cfg As New TT.Shiftshedule_Configuration(DatabaseFixture.id_client, DatabaseFixture.id_location) With {.HtmlColorHoliday = "#FF00FF", .HtmlColorSaturday = "#CCCCCC", .HtmlColorSunday = "#999999"}
         Dim header = TT.cls_shiftshedule_preview_header.pusf_GetPreviewData_All_Month(5, 2015, cfg)
         Assert.Equal({"Mai", "Fr 01.05.", "18"}, {header.Month_name, header.day1_worth, header.day1_calendarweek})
@@ -280,7 +280,7 @@ Public Class StatisticsTests
     <Fact>
     Public Sub I20_monthly_time_account_listing()
         Dim s = Staff("I20")
-        Dim a = TT.Timebooking_Listing.pusf_fill_timebooking_listing(s.a, 2, 2018, Config())
+        Dim a = TT.Timebooking_Listing.pusf_fill_timebooking_listing(s.a, 2, 2018, TimecalculationConfig())
         Assert.Equal({2, 28}, {a.Month, a.lst_timebooking_listing_position.Count})
         Dim work = a.lst_timebooking_listing_position(11)
         Assert.Equal({"09:00", "01:30", "11:30"}, {work.Net_hours, work.Day_overtime, work.Month_overtime})
@@ -288,13 +288,13 @@ Public Class StatisticsTests
         ' 10 hours carried from January; one day of 9 hours against 8; two sick days of 8 hours.
         Assert.Equal({10D, 8D, 9D, 1D, 16D, 2D, 0D}, {a.Overtime_previous_month, a.Target_time_summary, a.Working_time_summary, a.Difference_target_working_time, a.SickInMonth, a.sickDays_endOfMonth, a.UsedHoliday_endOfMonth})
         Assert.Equal("11:30", a.lst_timebooking_listing_position.Last.Month_overtime)
-        Dim all = TT.Timebooking_Listing.pusf_fill_timebooking_listing(2, 2018, Config())
+        Dim all = TT.Timebooking_Listing.pusf_fill_timebooking_listing(2, 2018, TimecalculationConfig())
         Dim b = all.Single(Function(l) l.Id_employee = s.b)
         Assert.Equal({-0.5D, 16D, 2D}, {b.Overtime_previous_month, b.HolidayInMonth, b.UsedHoliday_endOfMonth})
         Assert.Contains(all, Function(l) l.Id_employee = s.a)
         ' January takes the balance of 1 January; a balance given by hand replaces it.
-        db.Shift(s.b, #1/2/2018#, "Work", 1D)
-        Assert.Equal(-2D, TT.Timebooking_Listing.pusf_fill_timebooking_listing(s.b, 1, 2018, Config()).Overtime_previous_month)
-        Assert.Equal(5D, TT.Timebooking_Listing.pusf_fill_timebooking_listing(s.a, 2, 2018, Config(), True, 5D).Overtime_previous_month)
+        db.StoreShift(s.b, #1/2/2018#, "Work", 1D)
+        Assert.Equal(-2D, TT.Timebooking_Listing.pusf_fill_timebooking_listing(s.b, 1, 2018, TimecalculationConfig()).Overtime_previous_month)
+        Assert.Equal(5D, TT.Timebooking_Listing.pusf_fill_timebooking_listing(s.a, 2, 2018, TimecalculationConfig(), True, 5D).Overtime_previous_month)
     End Sub
 End Class
