@@ -140,9 +140,10 @@ Public Class Database_Mssql
     End Function
 
     ''' <summary>
-    ''' Reads the rows of cmd into new objects of type type, one per row.
+    ''' Reads the rows of cmd into new objects of type type, one per row; given into, only the first
+    ''' row, into that object (no row leaves it unchanged).
     ''' </summary>
-    Private Function prf_read(cmd As SqlCommand, type As Type, ignore As List(Of String), table As String, Optional only_first As Boolean = False) As List(Of Object)
+    Private Function prf_read(cmd As SqlCommand, type As Type, ignore As List(Of String), table As String, Optional into As Object = Nothing) As List(Of Object)
         Dim result As New List(Of Object)
         Dim props = puf_get_properties(type, ignore)
         Using conn = prf_open(cmd), reader = cmd.ExecuteReader
@@ -153,10 +154,10 @@ Public Class Database_Mssql
                 If prop IsNot Nothing Then map.Add(New KeyValuePair(Of Integer, PropertyInfo)(i, prop))
             Next
             While reader.Read
-                Dim obj = prf_new(type)
+                Dim obj = If(into, prf_new(type))
                 prs_set_row(obj, reader, map, table)
                 result.Add(obj)
-                If only_first Then Exit While
+                If into IsNot Nothing Then Exit While
             End While
         End Using
         Return result
@@ -184,23 +185,6 @@ Public Class Database_Mssql
         End If
     End Sub
 
-    ''' <summary>
-    ''' Fills obj in place from the first row of cmd; no row leaves obj unchanged.
-    ''' </summary>
-    Private Sub prs_fill_object(obj As Object, cmd As SqlCommand, ignore As List(Of String), table As String)
-        Dim props = puf_get_properties(obj.GetType, ignore)
-        Using conn = prf_open(cmd), reader = cmd.ExecuteReader
-            If Not reader.Read Then Return
-            Dim map As New List(Of KeyValuePair(Of Integer, PropertyInfo))
-            For i = 0 To reader.FieldCount - 1
-                Dim name = reader.GetName(i)
-                Dim prop = props.Find(Function(p) String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase))
-                If prop IsNot Nothing Then map.Add(New KeyValuePair(Of Integer, PropertyInfo)(i, prop))
-            Next
-            prs_set_row(obj, reader, map, table)
-        End Using
-    End Sub
-
     Private Shared Function prf_select(table As String, ignore As List(Of String), lst_param As List(Of cls_item_value), order As List(Of cls_item_value)) As SqlCommand
         Dim cmd As New SqlCommand
         cmd.CommandText = "SELECT * FROM " & prf_name(table) & prf_where(cmd, lst_param) & prf_order(order)
@@ -211,7 +195,7 @@ Public Class Database_Mssql
 #Region "Fill"
     Public Sub pus_fill_class(Of T)(ByRef obj As T, cmd As SqlCommand, Optional clear As Boolean = False) Implements IDatabase.pus_fill_class
         If obj Is Nothing Then obj = Activator.CreateInstance(Of T)()
-        prs_fill_object(obj, cmd, Nothing, Nothing)
+        prf_read(cmd, obj.GetType, Nothing, Nothing, obj)
     End Sub
 
     Public Sub pus_fill_class(Of T)(ByRef lst As List(Of T), cmd As SqlCommand, Optional clear As Boolean = False) Implements IDatabase.pus_fill_class
@@ -231,7 +215,7 @@ Public Class Database_Mssql
                     list.Add(item)
                 Next
             Else
-                prs_fill_object(obj, cmd, ignore, table)
+                prf_read(cmd, obj.GetType, ignore, table, obj)
             End If
         End Using
     End Sub
