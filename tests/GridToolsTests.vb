@@ -196,6 +196,25 @@ Public Class GridToolsTests
     End Sub
 
     <Fact>
+    Public Sub A4_A5_A6_integer_key_overloads_round_trip()
+        Dim grid = NewGrid(Of UltraGrid)("grdInt")
+        Col(grid, "Name").Header.Caption = "Artikel"
+        Assert.True(CI.gpf_UltraGrid_Speichern(Conn, "frmInt", grid, 1, True, True, 7, 3).status)
+        Dim loaded = NewGrid(Of UltraGrid)("grdInt")
+        Assert.True(CI.gpf_UltraGrid_Laden(Conn, "frmInt", loaded, 1, 7, 3).status)
+        Assert.Equal("Artikel", Col(loaded, "Name").Header.Caption)
+        Dim combo = NewGrid(Of UltraCombo)("cboInt")
+        Col(combo, "Name").Header.Caption = "Lager"
+        Assert.True(CI.gpf_UltraCombo_Speichern(Conn, "frmInt", combo, 1, True, True, 7, 3).status)
+        Dim loadedCombo = NewGrid(Of UltraCombo)("cboInt")
+        Assert.True(CI.gpf_UltraCombo_Laden(Conn, "frmInt", loadedCombo, 1, 7, 3).status)
+        Assert.Equal("Lager", Col(loadedCombo, "Name").Header.Caption)
+        Assert.True(CI.gpf_Object_Position_Size_Save(Conn, "frmInt", "pnlInt", "Size", 640, 480, 7, 3).status)
+        Dim size = CI.gpf_Object_Position_Size_Load(Conn, "frmInt", "pnlInt", "Size", 7, 3)
+        Assert.Equal({640, 480}, {size.x, size.y})
+    End Sub
+
+    <Fact>
     Public Sub A7_captions_from_inscriptions_on_the_open_form()
         db.Sql("INSERT INTO tbl_sys_inscriptions (form, control, name, band2, name2, text2, language) VALUES ('frmA7', 'ultrawingrid', 'grdA7', 0, 'Betrag', 'Summe', 'Deutsch')")
         Using form As New Form With {.Name = "frmA7", .ShowInTaskbar = False}
