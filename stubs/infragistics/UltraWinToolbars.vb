@@ -165,78 +165,38 @@ Namespace Infragistics.Win.UltraWinToolbars
   ''' A ribbon's tabs in the order added; Item takes an index or a key.
   ''' </summary>
   Public Class RibbonTabsCollection
+    Inherits KeyedItems(Of RibbonTab)
     Private ReadOnly _manager As UltraToolbarsManager
-    Private ReadOnly _tabs As New List(Of RibbonTab)
 
     Friend Sub New(ByVal manager As UltraToolbarsManager)
+      MyBase.New(Function(t) t.Key)
       _manager = manager
     End Sub
 
     Public Function Add(ByVal tab As RibbonTab) As RibbonTab
       tab.Manager = _manager
-      _tabs.Add(tab)
+      items.Add(tab)
       Return tab
     End Function
-
-    Public ReadOnly Property Count As Integer
-      Get
-        Return _tabs.Count
-      End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal index As Integer) As RibbonTab
-      Get
-        Return _tabs(index)
-      End Get
-    End Property
-
-    ''' <summary>
-    ''' Throws ArgumentException for an unknown key.
-    ''' </summary>
-    Default Public ReadOnly Property Item(ByVal key As String) As RibbonTab
-      Get
-        Return KeyedItem(_tabs, key, Function(t) t.Key)
-      End Get
-    End Property
   End Class
 
   ''' <summary>
   ''' A tab's groups in the order added; Item takes an index or a key.
   ''' </summary>
   Public Class RibbonGroupsCollection
+    Inherits KeyedItems(Of RibbonGroup)
     Private ReadOnly _tab As RibbonTab
-    Private ReadOnly _groups As New List(Of RibbonGroup)
 
     Friend Sub New(ByVal tab As RibbonTab)
+      MyBase.New(Function(g) g.Key)
       _tab = tab
     End Sub
 
     Public Function Add(ByVal group As RibbonGroup) As RibbonGroup
       group.Tab = _tab
-      _groups.Add(group)
+      items.Add(group)
       Return group
     End Function
-
-    Public ReadOnly Property Count As Integer
-      Get
-        Return _groups.Count
-      End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal index As Integer) As RibbonGroup
-      Get
-        Return _groups(index)
-      End Get
-    End Property
-
-    ''' <summary>
-    ''' Throws ArgumentException for an unknown key.
-    ''' </summary>
-    Default Public ReadOnly Property Item(ByVal key As String) As RibbonGroup
-      Get
-        Return KeyedItem(_groups, key, Function(g) g.Key)
-      End Get
-    End Property
   End Class
 #End Region
 
@@ -321,48 +281,32 @@ Namespace Infragistics.Win.UltraWinToolbars
   ''' The manager's tools in the order added; Item takes an index or a key.
   ''' </summary>
   Public Class RootToolsCollection
-    Private ReadOnly _tools As New List(Of ToolBase)
+    Inherits KeyedItems(Of ToolBase)
+
+    Public Sub New()
+      MyBase.New(Function(t) t.Key)
+    End Sub
 
     ''' <summary>
     ''' Throws ArgumentException when a tool with the same key is already there.
     ''' </summary>
     Public Sub Add(ByVal tool As ToolBase)
-      If _tools.Exists(Function(t) String.Equals(t.Key, tool.Key, StringComparison.OrdinalIgnoreCase)) Then
+      If items.Exists(Function(t) String.Equals(t.Key, tool.Key, StringComparison.OrdinalIgnoreCase)) Then
         Throw New ArgumentException("Key already exists: " & tool.Key, NameOf(tool))
       End If
-      _tools.Add(tool)
+      items.Add(tool)
     End Sub
-
-    Public ReadOnly Property Count As Integer
-      Get
-        Return _tools.Count
-      End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal index As Integer) As ToolBase
-      Get
-        Return _tools(index)
-      End Get
-    End Property
-
-    ''' <summary>
-    ''' Throws ArgumentException for an unknown key.
-    ''' </summary>
-    Default Public ReadOnly Property Item(ByVal key As String) As ToolBase
-      Get
-        Return KeyedItem(_tools, key, Function(t) t.Key)
-      End Get
-    End Property
   End Class
 
   ''' <summary>
   ''' A group's tools in the order added.
   ''' </summary>
   Public Class ToolsCollection
+    Inherits KeyedItems(Of ToolBase)
     Private ReadOnly _group As RibbonGroup
-    Private ReadOnly _tools As New List(Of ToolBase)
 
     Friend Sub New(ByVal group As RibbonGroup)
+      MyBase.New(Function(t) t.Key)
       _group = group
     End Sub
 
@@ -376,33 +320,46 @@ Namespace Infragistics.Win.UltraWinToolbars
         Throw New InvalidOperationException("The group is not on a ribbon tab of a toolbars manager.")
       End If
       Dim tool As ToolBase = _group.Tab.Manager.Tools(key)
-      _tools.Add(tool)
+      items.Add(tool)
       Return tool
     End Function
-
-    Public ReadOnly Property Count As Integer
-      Get
-        Return _tools.Count
-      End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal index As Integer) As ToolBase
-      Get
-        Return _tools(index)
-      End Get
-    End Property
   End Class
 #End Region
 
   ''' <summary>
-  ''' Key lookup shared by the keyed collections: keys are matched ignoring case.
+  ''' The items of a keyed collection in the order added; Item takes an index or a key, keys
+  ''' matched ignoring case.
   ''' </summary>
-  Friend Module KeyedLookup
-    Friend Function KeyedItem(Of T)(ByVal items As List(Of T), ByVal key As String, ByVal keyOf As Func(Of T, String)) As T
-      Dim index As Integer = items.FindIndex(Function(i) String.Equals(keyOf(i), key, StringComparison.OrdinalIgnoreCase))
-      If index < 0 Then Throw New ArgumentException("Key not found: " & key, NameOf(key))
-      Return items(index)
-    End Function
-  End Module
+  Public MustInherit Class KeyedItems(Of T)
+    Protected ReadOnly items As New List(Of T)
+    Private ReadOnly _keyOf As Func(Of T, String)
+
+    Protected Sub New(ByVal keyOf As Func(Of T, String))
+      _keyOf = keyOf
+    End Sub
+
+    Public ReadOnly Property Count As Integer
+      Get
+        Return items.Count
+      End Get
+    End Property
+
+    Default Public ReadOnly Property Item(ByVal index As Integer) As T
+      Get
+        Return items(index)
+      End Get
+    End Property
+
+    ''' <summary>
+    ''' Throws ArgumentException for an unknown key.
+    ''' </summary>
+    Default Public ReadOnly Property Item(ByVal key As String) As T
+      Get
+        Dim index As Integer = items.FindIndex(Function(i) String.Equals(_keyOf(i), key, StringComparison.OrdinalIgnoreCase))
+        If index < 0 Then Throw New ArgumentException("Key not found: " & key, NameOf(key))
+        Return items(index)
+      End Get
+    End Property
+  End Class
 
 End Namespace
