@@ -45,8 +45,11 @@ Public Class MasterdataDbTests
 
     <Fact>
     Public Sub D2_operation_group_save_load_list_delete()
-        Dim og As New masterdata.OperationGroup With {.Name = "Drehen", .Number = "AG-1", .LeadTime = 3, .Rework = True}
+        Dim og As New masterdata.OperationGroup With {.Name = "Drehen", .Number = "AG-1", .LeadTime = 3, .Rework = False}
         og.SaveClass()
+        og.Rework = True
+        og.SaveClass()
+        Assert.Equal(1, CInt(db.Sql("SELECT COUNT(*) FROM tbl_md_OperationGroup WHERE Id_OperationGroup = @p0", og.Id_OperationGroup)))
         Dim loaded As New masterdata.OperationGroup
         loaded.LoadClass(og.Id_OperationGroup)
         Assert.Equal("Drehen", loaded.Name)

@@ -253,24 +253,22 @@ Public Class Database_Mssql
 
 #Region "Save and delete"
     ''' <summary>
-    ''' INSERT when forced or the object is new; otherwise UPDATE by the filter (or the id property),
-    ''' and INSERT where the UPDATE found no row.
+    ''' INSERT when forced; otherwise UPDATE by the filter (or the id property), and INSERT where the
+    ''' UPDATE found no row: a keyed save of a new object writes the row its key names.
     ''' </summary>
     Public Sub pus_save_class(Of T)(ByRef obj As T, table As String, Optional ignore As List(Of String) = Nothing, Optional lst_param As List(Of cls_item_value) = Nothing,
                                     Optional force_insert As Boolean = False, Optional reserved As Object = Nothing, Optional insert_missing As Boolean = False) Implements IDatabase.pus_save_class
-        Dim cls = TryCast(obj, cls_functions)
         If lst_param Is Nothing OrElse lst_param.Count = 0 Then
             Dim id = puf_get_properties(obj.GetType, Nothing).Find(Function(p) String.Equals(p.Name, "id", StringComparison.OrdinalIgnoreCase))
             If id IsNot Nothing Then lst_param = New List(Of cls_item_value) From {New cls_item_value With {.item = id.Name, .value = id.GetValue(obj)}}
         End If
-        prs_save(obj, table, ignore, lst_param, force_insert OrElse (cls IsNot Nothing AndAlso cls.isNew))
+        prs_save(obj, table, ignore, lst_param, force_insert)
     End Sub
 
     Public Sub pus_save_class(Of T)(ByRef lst As List(Of T), table As String, Optional ignore As List(Of String) = Nothing, Optional keys As List(Of String) = Nothing,
                                     Optional reserved As Object = Nothing, Optional force_insert As Boolean = False) Implements IDatabase.pus_save_class
         For Each item In lst
-            Dim cls = TryCast(item, cls_functions)
-            prs_save(item, table, ignore, prf_key_filter(item, keys), force_insert OrElse (cls IsNot Nothing AndAlso cls.isNew))
+            prs_save(item, table, ignore, prf_key_filter(item, keys), force_insert)
         Next
     End Sub
 
