@@ -154,6 +154,23 @@ Public Class ReceiptDbTests
     End Sub
 
     <Fact>
+    Public Sub E8_percent_discounted_position_reads_back_and_is_taken_over_as_stored()
+        Dim fo = Form(10), fc = Form(20)
+        Dim offer = NewReceipt(fo)
+        Dim p As New Td.cls_position With {.id = Guid.NewGuid, .id_receipt = offer.id, .pos = 1, .position_type = "Artikel", .decimal_places = 2,
+            .discount_type = "percent", .retail_price = 79.9D, .quantity = 4D, .discount_percent = 12.5D}
+        p.puos_save(fo)
+        Dim order = NewReceipt(fc)
+        order.decimal_places = 2
+        order.pus_TakeoverPosition(fc, "offer", p.id, True)
+        order.pus_takeover("offer", "contract", "contract_position", Positions(offer, fo), False, 10, offer.receipt_number, offer.receipt_date, 20, fc)
+        For Each line In Positions(offer, fo).Concat(Positions(order, fc))
+            Assert.Equal("percent", line.discount_type)
+            Assert.Equal({9.99D, 12.5D, 69.91D, 279.64D}, {line.discount_amount, line.discount_percent, line.retail_net_price, line.retail_net_price_summary})
+        Next
+    End Sub
+
+    <Fact>
     Public Sub E5_to_E9_offer_taken_over_into_order_changed_and_deleted()
         Dim fo = Form(10), fc = Form(20)
         Dim offer = NewReceipt(fo)

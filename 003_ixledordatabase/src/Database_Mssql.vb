@@ -173,11 +173,13 @@ Public Class Database_Mssql
     End Function
 
     Private Shared Sub prs_set_row(obj As Object, reader As IDataRecord, map As List(Of KeyValuePair(Of Integer, PropertyInfo)), table As String)
+        Dim cls = TryCast(obj, cls_functions)
+        If cls IsNot Nothing Then cls.isLoading = True
         For Each entry In map
             entry.Value.SetValue(obj, prf_convert(reader.GetValue(entry.Key), entry.Value.PropertyType))
         Next
-        Dim cls = TryCast(obj, cls_functions)
         If cls IsNot Nothing Then
+            cls.isLoading = False
             cls.isNew = False
             cls.isChanged = False
             cls.isSaved = True

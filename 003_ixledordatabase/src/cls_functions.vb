@@ -25,6 +25,10 @@ Public Class cls_functions
     ''' Table the object was last filled from.
     ''' </summary>
     Public dataTable As String
+    ''' <summary>
+    ''' True while a stored row's values are set, so setters that derive values leave them as stored.
+    ''' </summary>
+    Public isLoading As Boolean
 
     ''' <summary>
     ''' On a real change the field takes the value, the object counts as changed and PropertyChanged

@@ -2337,13 +2337,14 @@ Namespace data
                         List_Value.Item(0).value = cls_position_takeover.id
                         ' The source state is loaded only for its carried Quantity.
                         Call ixledor.global.variables.cls_database_global.pus_fill_class(cls_state, "tbl_td_receipt_state", , List_Value)
+                        ' The values are copied as they are; the explicit set_quantity run below
+                        ' settles the derived values. position_state discards whatever is
+                        ' assigned to it.
+                        cls_position.isLoading = True
                         For Each pi In pis
-                            ' Each SetValue runs the setter, so the price setters already
-                            ' recalculate while copying. GetProperties gives no fixed order, so
-                            ' the explicit set_quantity run below is what settles the derived
-                            ' values. position_state discards whatever is assigned to it.
                             pi.SetValue(cls_position, pi.GetValue(cls_position_takeover, Nothing), Nothing)
                         Next
+                        cls_position.isLoading = False
                         ' A fresh id keeps the save below from overwriting the source row.
                         cls_position.id = System.Guid.NewGuid()
                         For Each itm In cls_position.List_State
@@ -3931,6 +3932,7 @@ Namespace data
             ''' position's decimal_places; most line totals are rounded to 2 places.
             ''' </summary>
             Public Overridable Sub pus_calculate(ByVal changedVar As String)
+                If isLoading Then Exit Sub
                 Try
 
                     Select Case changedVar.ToLower
