@@ -60,11 +60,15 @@ Public Class StaffTests
 
     <Fact>
     Public Sub F2_lists_the_employees_of_a_report()
-        Dim a = SavedEmployee("F2 a"), b = SavedEmployee("F2 b"), report = Guid.NewGuid
-        db.Sql("INSERT INTO tbl_md_employee_reports (id_employee, id_report) VALUES (@p0, @p1)", b.id, report)
+        Dim a = SavedEmployee("F2 a"), b = SavedEmployee("F2 b"), c = SavedEmployee("F2 c", True), report = Guid.NewGuid
+        For Each e In {b, c}
+            db.Sql("INSERT INTO tbl_md_employee_reports (id_employee, id_report) VALUES (@p0, @p1)", e.id, report)
+        Next
         Dim list = Employee.pusf_Fill_Employee_List(False, False, report)
         Assert.Equal(b.id, list.Single.id)
         Assert.Equal({"C-1", "C-2"}, Cards(list.Single))
+        Assert.Equal(c.id, Employee.pusf_Fill_Employee_List(True, False, report).Single.id)
+        Assert.Equal({b.id, c.id}, Employee.pusf_Fill_Employee_List(False, True, report).Select(Function(x) x.id))
     End Sub
 
     <Fact>

@@ -674,9 +674,10 @@ Public Class staff
 
                 cmd_Employee.CommandText = "SELECT tbl_md_employee.*
                         FROM tbl_md_employee INNER JOIN tbl_md_employee_reports ON tbl_md_employee.id = tbl_md_employee_reports.id_employee
-                        WHERE (tbl_md_employee_reports.id_report = @id_report) 
+                        WHERE (tbl_md_employee_reports.id_report = @id_report) " & String.Concat(lst_condition.Select(Function(itm) "AND (tbl_md_employee." & itm.item & " " & itm.puf_sql_operator & " @" & itm.item & ") ")) & "
                         ORDER BY tbl_md_employee.name, tbl_md_employee.firstname"
                 cmd_Employee.Parameters.AddWithValue("id_report", _id_report)
+                lst_condition.ForEach(Sub(itm) cmd_Employee.Parameters.AddWithValue(itm.item, itm.value))
 
                 variables.cls_database_global.pus_fill_class(returnValue, cmd_Employee, False)
 
