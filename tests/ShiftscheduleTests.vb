@@ -237,6 +237,8 @@ Public Class ShiftscheduleTests
         Assert.Equal(3, back.Selection_2)
         Assert.True(back.Show_overtime)
         Assert.False(back.puf_getChangestate())
+        back.Show_holiday_from_to = True
+        Assert.True(back.puf_getChangestate())
     End Sub
 
     <Fact>

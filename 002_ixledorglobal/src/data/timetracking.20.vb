@@ -674,7 +674,7 @@ Partial Public Class timetracking
                 Return Me._show_holiday_from_to
             End Get
             Set(value As Boolean)
-                Me._show_holiday_from_to = value
+                Me.prs_Property_Changed(Me._show_holiday_from_to, value, NameOf(Me.Show_holiday_from_to))
             End Set
         End Property
 
