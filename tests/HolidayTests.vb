@@ -12,7 +12,7 @@ Public Class HolidayTests
     <Fact>
     Public Sub G8_easter_sunday_and_movable_feasts()
         Dim y2024 = H.pusf_get_all_holidays_for_year(2024)
-        Assert.Equal(17, y2024.Count)
+        Assert.Equal(19, y2024.Count)
         Assert.Equal(#3/31/2024#, DateOf(y2024, "Ostersonntag"))
         Assert.Equal(#4/20/2025#, DateOf(H.pusf_get_all_holidays_for_year(2025), "Ostersonntag"))
         Assert.Equal(#3/29/2024#, DateOf(y2024, "Karfreitag"))
@@ -43,5 +43,9 @@ Public Class HolidayTests
         Assert.Equal({"Heilige Drei Könige"}, names(H.Country_States.SachsenAnhalt).Intersect(regional))
         Assert.Equal({"Mariä Himmelfahrt", "Allerheiligen", "Fronleichnam"}, names(H.Country_States.Saarland).Intersect(regional))
         Assert.Equal({"Allerheiligen", "Fronleichnam"}, names(H.Country_States.NordrheinWestfalen).Intersect(regional))
+        ' Sachsen alone: Reformationstag and Buß- und Bettag, the Wednesday before 23 November.
+        Dim sachsen = H.pusf_get_holidays_for_year_and_countrystate(2027, H.Country_States.Sachsen)
+        Assert.Equal({#10/31/2027#, #11/17/2027#}, {DateOf(sachsen, "Reformationstag"), DateOf(sachsen, "Buß- und Bettag")})
+        Assert.Equal(#11/22/2023#, DateOf(H.pusf_get_all_holidays_for_year(2023), "Buß- und Bettag"))
     End Sub
 End Class

@@ -120,6 +120,12 @@ Partial Public Class timetracking
                  ._type = Holiday_Types.TagDerDeutschenEinheit
                                                                      }
 
+                Dim holiday_reformation As cls_regular_holiday = New cls_regular_holiday With {
+                ._holiday_date = CDate("31.10." & year_str),
+                ._name = "Reformationstag",
+                ._type = Holiday_Types.Reformationstag
+                                                                    }
+
                 Dim holiday_allsaints As cls_regular_holiday = New cls_regular_holiday With {
                 ._holiday_date = CDate("01.11." & year_str),
                 ._name = "Allerheiligen",
@@ -204,10 +210,16 @@ Partial Public Class timetracking
        ._type = Holiday_Types.Fronleichnam
                     }
 
+                'Mittwoch vor dem 23. November
+                Dim holiday_repentance As cls_regular_holiday = New cls_regular_holiday With {
+       ._holiday_date = CDate("22.11." & year_str).AddDays(-((CDate("22.11." & year_str).DayOfWeek - DayOfWeek.Wednesday + 7) Mod 7)),
+       ._name = "Buß- und Bettag",
+       ._type = Holiday_Types.BussUndBettag
+                    }
 
-                ' Seventeen entries, fixed dates first and Easter-based ones after. The region
+                ' Nineteen entries, fixed dates first and calculated ones after. The region
                 ' filter keeps this order.
-                Return New List(Of cls_regular_holiday) From {holiday_newYear, holiday_threeKings, holiday_labourDay, holiday_mary, holiday_unity, holiday_allsaints, holiday_christmas_1, holiday_christmas_2, holiday_christmas_3, holiday_newyearseve, holiday_easter, holiday_easter_monday, holiday_good_friday, holiday_ascension, holiday_whitsunday, holiday_whitmonday, holiday_corpus_christi}
+                Return New List(Of cls_regular_holiday) From {holiday_newYear, holiday_threeKings, holiday_labourDay, holiday_mary, holiday_unity, holiday_reformation, holiday_allsaints, holiday_christmas_1, holiday_christmas_2, holiday_christmas_3, holiday_newyearseve, holiday_easter, holiday_easter_monday, holiday_good_friday, holiday_ascension, holiday_whitsunday, holiday_whitmonday, holiday_corpus_christi, holiday_repentance}
 
             Catch ex As Exception
                 Throw ex
@@ -307,6 +319,9 @@ Partial Public Class timetracking
 
                         Return (countryState = Country_States.BadenWuerttemberg Or countryState = Country_States.Bayern Or _
                                countryState = Country_States.NordrheinWestfalen Or countryState = Country_States.RheinlandPfalz Or countryState = Country_States.Saarland)
+
+                    Case Holiday_Types.Reformationstag
+                        Return countryState = Country_States.Sachsen
 
                     Case Holiday_Types.BussUndBettag
                         Return countryState = Country_States.Sachsen

@@ -24,6 +24,7 @@ Partial Public Class timetracking
             Pfingstmontag
             Fronleichnam
             BussUndBettag
+            Reformationstag
         End Enum
         Public Enum Country_States
             BadenWuerttemberg
