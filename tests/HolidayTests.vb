@@ -1,8 +1,12 @@
 Imports H = ixledor.global.data.timetracking.cls_regular_holiday
 
+<Collection("database")>
 Public Class HolidayTests
-    Public Sub New()
+    Private ReadOnly db As DatabaseFixture
+
+    Public Sub New(fixture As DatabaseFixture)
         UseGermanCulture()
+        db = fixture
     End Sub
 
     Private Shared Function DateOf(lst As List(Of H), name As String) As Date
@@ -47,5 +51,20 @@ Public Class HolidayTests
         Dim sachsen = H.pusf_get_holidays_for_year_and_countrystate(2027, H.Country_States.Sachsen)
         Assert.Equal({#10/31/2027#, #11/17/2027#}, {DateOf(sachsen, "Reformationstag"), DateOf(sachsen, "Buß- und Bettag")})
         Assert.Equal(#11/22/2023#, DateOf(H.pusf_get_all_holidays_for_year(2023), "Buß- und Bettag"))
+    End Sub
+
+    <Fact>
+    Public Sub G8_holiday_of_the_session_location_filled_and_saved_by_its_id()
+        Dim bayern = DatabaseFixture.id_location, sachsen = Guid.NewGuid
+        H.pusf_get_holidays_for_year_from_db(DatabaseFixture.id_client, bayern, 2027, H.Country_States.Bayern)
+        H.pusf_get_holidays_for_year_from_db(DatabaseFixture.id_client, sachsen, 2027, H.Country_States.Sachsen)
+        Dim may As New H
+        may.pus_fill(#5/1/2027#)
+        Assert.Equal(bayern, may.Id_Location)
+        may.Name = "Maifeiertag"
+        may.pus_save()
+        For Each row In {({bayern, "Maifeiertag"}), ({sachsen, "Erster Mai"})}
+            Assert.Equal(1, db.Sql("SELECT COUNT(*) FROM tbl_sys_holiday WHERE Id_Location = @p0 AND Holiday_date = '2027-05-01' AND Name = @p1", row(0), row(1)))
+        Next
     End Sub
 End Class

@@ -51,20 +51,6 @@ Public Class TimeBookingTests
     End Sub
 
     <Fact>
-    Public Sub G8_holiday_filled_and_saved_by_its_date()
-        Dim holiday As New H With {.Id = Guid.NewGuid, .Id_Client = Guid.NewGuid, .Holiday_date = #8/8/2031#, .Name = "Friedensfest"}
-        holiday.pus_save()
-        Dim back As New H
-        back.pus_fill(#8/8/2031#)
-        Assert.Equal(holiday.Id, back.Id)
-        Assert.Equal("Friedensfest", back.Name)
-        back.Name = "Hohes Friedensfest"
-        back.pus_save()
-        Assert.Equal("Hohes Friedensfest", db.Sql("SELECT Name FROM tbl_sys_holiday WHERE Holiday_date = '2031-08-08'"))
-        Assert.Equal(1, db.Sql("SELECT COUNT(*) FROM tbl_sys_holiday WHERE Holiday_date = '2031-08-08'"))
-    End Sub
-
-    <Fact>
     Public Sub G9_day_booking_from_stamps()
         Dim emp = Guid.NewGuid
         Dim booking As New TT.cls_time_booking(True) With {.Id_employee = emp, .Date = #3/4/2024#, .Worktime_summary = 480, .Bookingtime_from = "06:00", .Bookingtime_to = "18:00"}

@@ -355,8 +355,8 @@ Partial Public Class timetracking
 
                 Dim primaryKeys_tbl As New List(Of String)
 
-                ' holiday_date is the key passed for the table save.
-                primaryKeys_tbl.Add("holiday_date")
+                ' Each row is keyed by its new Id: other locations hold the same dates.
+                primaryKeys_tbl.Add("id")
 
                 ixledor.global.variables.cls_database_global.pus_save_class(holidaysForCountrystateAndYear, "tbl_sys_holiday",
                                                                           Nothing, primaryKeys_tbl, Nothing, False)

@@ -81,6 +81,8 @@ Partial Public Class timetracking
             Try
                 Dim lstitem_value As New List(Of database.cls_item_value)
                 lstitem_value.Add(New database.cls_item_value With {.item = "holiday_date", .value = holidaydate})
+                lstitem_value.Add(New database.cls_item_value With {.item = "id_client", .value = system_config.pcls_credentials.id_client})
+                lstitem_value.Add(New database.cls_item_value With {.item = "id_location", .value = system_config.pcls_credentials.id_location})
                 variables.cls_database_global.pus_fill_class(Me, "tbl_sys_holiday",, lstitem_value)
                 Me.pus_AcceptChanges()
             Catch ex As Exception
@@ -91,7 +93,7 @@ Partial Public Class timetracking
         Public Sub pus_save()
             Try
                 Dim lstitem_value As New List(Of database.cls_item_value)
-                lstitem_value.Add(New database.cls_item_value With {.item = "holiday_date", .value = _holiday_date})
+                lstitem_value.Add(New database.cls_item_value With {.item = "id", .value = _id})
                 variables.cls_database_global.pus_save_class(Me, "tbl_sys_holiday",, lstitem_value, False)
                 Me.pus_AcceptChanges()
             Catch ex As Exception
