@@ -101,6 +101,7 @@ Public Class TimeCalculationTests
         ' The second stamp within two minutes is set inactive (4).
         Assert.Equal("07:58/0 07:59/0x 12:00/8 12:30/8 16:30/0", Stamps(b2))
         Assert.Equal("4,False,30,482", Result(emp, day.AddDays(1)))
+        Assert.StartsWith("Der Mitarbeiter hat doppelt gebucht.", Protocol(emp, day.AddDays(1)))
         Assert.Equal(2, TT.cls_time_booking.pusf_get_timebooking(emp, day.AddDays(1)).Work_overtime_minute)
     End Sub
 
@@ -119,6 +120,7 @@ Public Class TimeCalculationTests
         Assert.Equal("06:00/99 16:30/0", Stamps(ids(2)))
         Assert.Equal("-,True,0,630", Result(emp, day.AddDays(2)))
         Assert.Equal("07:55/0 20:00/100", Stamps(ids(3)))
+        Assert.StartsWith("Der Mitarbeiter ist zu spät gegangen. Uhrzeit: 21:00:00", Protocol(emp, day.AddDays(3)))
         Assert.StartsWith("Der Mitarbeiter war nicht anwesend.", Protocol(emp, day.AddDays(4)))
     End Sub
 

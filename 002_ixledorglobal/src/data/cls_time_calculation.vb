@@ -107,6 +107,9 @@ Partial Public Class timetracking
                             If prsf_check_duplicate_timerecords(.lst_timerecords, cls_timecalc_config.Duplicate_minutes) = True Then
                                 shiftworth.cls_timebookings.Fail = True
                                 shiftworth.cls_timebookings.Fail_number = 4
+                                If cls_timecalc_config.Show_exception_duplicate_booking Then
+                                    timetracking.cls_timetracking_protocol.prss_write_timetracking_protocol(shiftworth.cls_timebookings, "Der Mitarbeiter hat doppelt gebucht. - " & shiftworth.Date.ToShortDateString, True)
+                                End If
                             End If
                         End If
 
@@ -335,11 +338,14 @@ Partial Public Class timetracking
                             timetracking.cls_timetracking_protocol.prss_write_timetracking_protocol(shiftworth.cls_timebookings, "Der Mitarbeiter hat sich nicht abgemeldet. - " & shiftworth.Date, True)
                         End If
                     ElseIf lastRecord.State = 0 AndAlso lastRecord.Datetime > worktime_go AndAlso worktime_go < Now AndAlso lastRecord.Type <> 101 Then
+                        shiftworth.cls_timebookings.Fail = True
+                        shiftworth.cls_timebookings.Fail_number = 2
+                        If cls_timecalc_config.Show_exception_go_to_late Then
+                            timetracking.cls_timetracking_protocol.prss_write_timetracking_protocol(shiftworth.cls_timebookings, "Der Mitarbeiter ist zu spät gegangen. Uhrzeit: " & lastRecord.Time.ToString & " " & lastRecord.Date.ToShortDateString, True)
+                        End If
                         lastRecord.Time = worktime_go.TimeOfDay
                         lastRecord.Type = 100
                         lastRecord.Description = "Automatische Buchung: Geht"
-                        shiftworth.cls_timebookings.Fail = True
-                        shiftworth.cls_timebookings.Fail_number = 2
                     ElseIf lastRecord.State = 0 AndAlso lastRecord.Datetime < worktime_to AndAlso worktime_go < Now AndAlso lastRecord.Type <> 101 Then
                         shiftworth.cls_timebookings.Fail = True
                         shiftworth.cls_timebookings.Fail_number = 1
