@@ -146,11 +146,12 @@ Public Class TimeCalculationTests
         Dim f = ShiftValue("F", 0)
         Dim b1 = WorkDay(emp, day, f, "07:55", "16:40")
         WorkDay(emp, day.AddDays(1), f, "07:55", "11:50/8", "12:35/8", "16:40")
+        WorkDay(emp, day.AddDays(2), f)
         Dim cfg = Config()
         cfg.Correct_breaktime = True
         TT.Service = True
         Try
-            TT.cls_time_calculation.puss_calculate_time_for_datespan(day, day.AddDays(1), cfg, True)
+            TT.cls_time_calculation.puss_calculate_time_for_datespan(day, day.AddDays(2), cfg, True)
         Finally
             TT.Service = False
         End Try
@@ -159,6 +160,9 @@ Public Class TimeCalculationTests
         Assert.Equal("5,False,30,495", Result(emp, day))
         Assert.StartsWith("Eine automatische Buchung der Pausen", Protocol(emp, day))
         Assert.Equal("9,False,45,480", Result(emp, day.AddDays(1)))
+        ' A day without stamps is absent (11) only, with no break check.
+        Assert.Equal("11,False,0,0", Result(emp, day.AddDays(2)))
+        Assert.Equal(1, db.Sql("SELECT COUNT(*) FROM tbl_sys_timetracking_protocol WHERE Id_employee = @p0 AND Timebooking_date = @p1", emp, day.AddDays(2)))
     End Sub
 
     <Fact>

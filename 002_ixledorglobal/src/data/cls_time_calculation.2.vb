@@ -36,7 +36,7 @@ Partial Public Class timetracking
             ' Exceptions are rethrown to the caller, so a failed check stops the surrounding
             ' calculation.
             Try
-                If worktime IsNot Nothing Then
+                If worktime IsNot Nothing AndAlso shiftworth.cls_timebookings.lst_timerecords.Exists(Function(r) Not r.Inactive) Then
                     Dim obj_bookingdate_to As Date
                     With shiftworth.cls_timebookings
 
