@@ -289,7 +289,7 @@ Public Class TimeBookingTests
         Dim port = CInt(ConfigurationManager.AppSettings("timeterminal_port"))
         Using terminal As New timeterminal.TimeTerminal(address, port, 7)
             For i = 0 To 26
-                terminal.AddRecord("47" & i, 1 - i Mod 2, #3/4/2024 7:58:12#.AddMinutes(i))
+                terminal.AddRecord("47" & i, If(i = 1, 8, 0), #3/4/2024 7:58:12#.AddMinutes(i))
             Next
             Dim tool As New TT.cls_timerecordingtool With {.RemoteIP = address, .RemotePort = port, .set_DeviceId = 7}
             Assert.True(tool.OpenConnection())
@@ -297,8 +297,8 @@ Public Class TimeBookingTests
             Dim records = tool.GetAllRecords()
             Assert.Equal(27, records.Count)
             Dim last = records(26)
-            Assert.Equal({"27", "4726", "1", "04.03.2024", "08:24:12"}, {last.Number, last.Cardnumber, last.State, last.Date_str, last.Time_str})
-            Assert.Equal("0", records(1).State)
+            Assert.Equal({"27", "4726", "0", "04.03.2024", "08:24:12"}, {last.Number, last.Cardnumber, last.State, last.Date_str, last.Time_str})
+            Assert.Equal("8", records(1).State)
             Assert.Contains("A", tool.ClearDatabase())
             Assert.Equal(0, terminal.Count)
             Assert.Null(tool.GetAllRecords())

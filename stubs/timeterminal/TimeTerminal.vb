@@ -32,10 +32,11 @@ Public Class TimeTerminal
         accepting.Start()
     End Sub
 
-    ''' <summary>Stores one stamp: card number, state (1 comes, 0 goes) and the moment.</summary>
-    Public Sub AddRecord(cardnumber As String, state As Integer, moment As Date)
+    ''' <summary>Stores one stamp: card number, stamp type (the collection run takes it as the record's Type:
+    ''' 0 a come or go stamp, their order telling which; 8 a break stamp) and the moment.</summary>
+    Public Sub AddRecord(cardnumber As String, type As Integer, moment As Date)
         SyncLock rows
-            rows.Add(next_number & "," & cardnumber & "," & state & "," & moment.ToString("dd.MM.yyyy") & "," & moment.ToString("HH:mm:ss"))
+            rows.Add(next_number & "," & cardnumber & "," & type & "," & moment.ToString("dd.MM.yyyy") & "," & moment.ToString("HH:mm:ss"))
             next_number += 1
         End SyncLock
     End Sub
