@@ -101,6 +101,7 @@ Public Class TimeCalculationTests
         ' The second stamp within two minutes is set inactive (4).
         Assert.Equal("07:58/0 07:59/0x 12:00/8 12:30/8 16:30/0", Stamps(b2))
         Assert.Equal("4,False,30,482", Result(emp, day.AddDays(1)))
+        Assert.StartsWith("Der Mitarbeiter hat doppelt gebucht.", Protocol(emp, day.AddDays(1)))
         Assert.Equal(2, TT.cls_time_booking.pusf_get_timebooking(emp, day.AddDays(1)).Work_overtime_minute)
     End Sub
 
@@ -119,6 +120,7 @@ Public Class TimeCalculationTests
         Assert.Equal("06:00/99 16:30/0", Stamps(ids(2)))
         Assert.Equal("-,True,0,630", Result(emp, day.AddDays(2)))
         Assert.Equal("07:55/0 20:00/100", Stamps(ids(3)))
+        Assert.StartsWith("Der Mitarbeiter ist zu spät gegangen. Uhrzeit: 21:00:00", Protocol(emp, day.AddDays(3)))
         Assert.StartsWith("Der Mitarbeiter war nicht anwesend.", Protocol(emp, day.AddDays(4)))
     End Sub
 
@@ -144,11 +146,12 @@ Public Class TimeCalculationTests
         Dim f = ShiftValue("F", 0)
         Dim b1 = WorkDay(emp, day, f, "07:55", "16:40")
         WorkDay(emp, day.AddDays(1), f, "07:55", "11:50/8", "12:35/8", "16:40")
+        WorkDay(emp, day.AddDays(2), f)
         Dim cfg = Config()
         cfg.Correct_breaktime = True
         TT.Service = True
         Try
-            TT.cls_time_calculation.puss_calculate_time_for_datespan(day, day.AddDays(1), cfg, True)
+            TT.cls_time_calculation.puss_calculate_time_for_datespan(day, day.AddDays(2), cfg, True)
         Finally
             TT.Service = False
         End Try
@@ -157,6 +160,9 @@ Public Class TimeCalculationTests
         Assert.Equal("5,False,30,495", Result(emp, day))
         Assert.StartsWith("Eine automatische Buchung der Pausen", Protocol(emp, day))
         Assert.Equal("9,False,45,480", Result(emp, day.AddDays(1)))
+        ' A day without stamps is absent (11) only, with no break check.
+        Assert.Equal("11,False,0,0", Result(emp, day.AddDays(2)))
+        Assert.Equal(1, db.Sql("SELECT COUNT(*) FROM tbl_sys_timetracking_protocol WHERE Id_employee = @p0 AND Timebooking_date = @p1", emp, day.AddDays(2)))
     End Sub
 
     <Fact>
