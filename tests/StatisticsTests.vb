@@ -220,7 +220,7 @@ Public Class StatisticsTests
         db.InsertRow("tbl_SD_LZK_Monat", "ID", Guid.NewGuid, "ID_tbl_SD_Mitarbeiter", b, "Jahr", 2016, "Monat", 1, "LZK_Gesamt", 1.5D)
         Dim rows = Two(TT.cls_timerecording_preview.pusf_load_timerecording_preview(2, 2016), Function(r) r.ID_Employee, (a, b))
         Dim p = rows(0)
-        Assert.Equal({"Februar", "I18A Eva"}, {p.Month, p.Employee_name})
+        Assert.Equal({"Februar", "I18A Eva", "Testfirma"}, {p.Month, p.Employee_name, p.Clientname})
         Assert.Equal({2.5D, 1D, 8D}, {p.Takeover_lzk_previous_month, p.Sick_summary, p.Sick_in_month})
         Dim days = p.List_Timerecording_Preview_Day
         Assert.Equal({"Mo", "Früh", "07:00", "15:45"}, {days(0).Day_name, days(0).Type, days(0).Start, days(0).End})

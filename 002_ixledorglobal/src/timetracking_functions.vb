@@ -575,11 +575,11 @@ Public Class timetracking_functions
         Try
             Dim lst_clauses As New List(Of database.cls_item_value)
             lst_clauses.Add(New database.cls_item_value With {.item = "id_employee", .value = id_employee})
-            ' Both month bounds are inclusive. Entries flagged No_Holiday_Reduction are counted
-            ' too, unlike the date-range vacation counts.
+            ' Both month bounds are inclusive.
             lst_clauses.Add(New database.cls_item_value With {.item = "MONTH(date)", .value = month_from, .Function = True, .Operator = cls_item_value.Operator_Type.GreatherEquals})
             lst_clauses.Add(New database.cls_item_value With {.item = "MONTH(date)", .value = month_to, .Function = True, .Operator = cls_item_value.Operator_Type.LesserEquals})
             lst_clauses.Add(New database.cls_item_value With {.item = "YEAR(date)", .value = year, .Function = True, .Operator = cls_item_value.Operator_Type.Equals})
+            lst_clauses.Add(New database.cls_item_value With {.item = "No_holiday_reduction", .value = True, .Operator = cls_item_value.Operator_Type.Different})
 
             Return cls_database_global.puf_select_aggregate(Of Decimal)("holiday", "tbl_td_shiftshedule", lst_clauses, database.IDatabase.aggregate_type.SUM)
         Catch ex As Exception
@@ -850,10 +850,10 @@ SELECT @holiday - @used_holiday;"
     Public Shared Function pusf_get_vacacion_count(year As Integer, idEmployee As Guid) As Decimal
         Try
             Dim lst_clauses As New List(Of database.cls_item_value)
-            ' Covers the whole calendar year. No_holiday_reduction entries are not filtered out
-            ' here, unlike the two other overloads.
+            ' Covers the whole calendar year.
             lst_clauses.Add(New database.cls_item_value With {.item = "YEAR(date)", .value = year, .Function = True, .Operator = cls_item_value.Operator_Type.Equals})
             lst_clauses.Add(New database.cls_item_value With {.item = "id_employee", .value = idEmployee})
+            lst_clauses.Add(New database.cls_item_value With {.item = "No_holiday_reduction", .value = True, .Operator = cls_item_value.Operator_Type.Different})
 
             Return cls_database_global.puf_select_aggregate(Of Decimal)("holiday", "tbl_td_shiftshedule", lst_clauses, database.IDatabase.aggregate_type.SUM)
         Catch ex As Exception

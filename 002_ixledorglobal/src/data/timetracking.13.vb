@@ -158,7 +158,7 @@ Partial Public Class timetracking
                     With timerecording_preview
                         'month and employee parameter
                         .ID_Employee = employee.id
-                        .Clientname = "Example Industries Ltd"
+                        .Clientname = system_config.pcls_credentials.client_name
                         .Employee_name = employee.Name & " " & employee.Firstname
                         .Employee_number = employee.Number.ToString
                         .Month = MonthName(month, False)
