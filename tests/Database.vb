@@ -40,7 +40,7 @@ Public Class DatabaseFixture
         system_config.pcls_client.id = id_client
         system_config.pcls_client.language = "de"
         system_config.pcls_client.style_path = AppDomain.CurrentDomain.BaseDirectory
-        system_config.pcls_client.style_name = "grid.xml"
+        system_config.pcls_client.style_name = "ixledor GridStandard.xml"
         With system_config.pcls_active_session
             .id_user = id_user : .id_client = id_client : .id_location = id_location
         End With

@@ -80,6 +80,19 @@ Public Class GridToolsTests
     End Sub
 
     <Fact>
+    Public Sub A1_format_without_client_style_applies_the_standard_preset()
+        Dim style = system_config.pcls_client.style_name
+        system_config.pcls_client.style_name = Nothing
+        Try
+            Dim grid = NewGrid(Of UltraGrid)("grdA1d")
+            Assert.True(CI.gpf_UltraGrid_Format(grid, _ApplyPresetFromXml:=True).status)
+            Assert.Equal(250, Col(grid, "Name").Width)
+        Finally
+            system_config.pcls_client.style_name = style
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub A1_search_grid_applies_preset_hides_ids_and_translates_captions()
         db.Sql("INSERT INTO tbl_sys_inscriptions (form, name, band2, name2, text2, sorting, language) VALUES ('default', 'default', 0, 'Betrag', 'Summe', 1, 'de')")
         Dim grid = NewGrid(Of UltraGrid)("grdA1s")
@@ -190,6 +203,7 @@ Public Class GridToolsTests
 
     <Fact>
     Public Sub A6_object_position_of_current_user_reads_saved_x_y()
+        CI.gpf_Object_Position_Size_Save(Conn, "frmA6o", "pnlA6o", "Size", 800, 600, DatabaseFixture.id_user, client)
         CI.gpf_Object_Position_Size_Save(Conn, "frmA6o", "pnlA6o", "Position", 15, 25, DatabaseFixture.id_user, client)
         Dim pos = CI.ObjectPosition(New system_config.cls_forms With {.formname = "frmA6o"}, New Panel With {.Name = "pnlA6o"})
         Assert.Equal({15, 25}, {pos.PosX, pos.PosY})

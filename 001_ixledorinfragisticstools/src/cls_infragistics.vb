@@ -285,9 +285,10 @@ Public Class cls_infragistics
   Public Shared Function ObjectPosition(_ClsForm As system_config.cls_forms, _Object As Control) As system_config.ObjectPosition
     Dim _result As New system_config.ObjectPosition
     Try
-      Dim _cmd As New SqlClient.SqlCommand("SELECT X AS PosX, Y AS PosY FROM tbl_sys_user_settings_objects WHERE Form = @Form AND Object = @Object AND IDUser = @IDUser AND IDMandant = @IDMandant")
+      Dim _cmd As New SqlClient.SqlCommand("SELECT X AS PosX, Y AS PosY FROM tbl_sys_user_settings_objects WHERE Form = @Form AND Object = @Object AND Art = @Art AND IDUser = @IDUser AND IDMandant = @IDMandant")
       _cmd.Parameters.AddWithValue("@Form", _ClsForm.formname)
       _cmd.Parameters.AddWithValue("@Object", _Object.Name)
+      _cmd.Parameters.AddWithValue("@Art", "Position")
       _cmd.Parameters.AddWithValue("@IDUser", system_config.pcls_credentials.id_user)
       _cmd.Parameters.AddWithValue("@IDMandant", system_config.pcls_credentials.id_client)
       variables.cls_database_global.pus_fill_class(_result, _cmd)
