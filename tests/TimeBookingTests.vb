@@ -176,6 +176,24 @@ Public Class TimeBookingTests
     End Sub
 
     <Fact>
+    Public Sub G12_loaded_row_and_its_breaks_recalculate_on_edit()
+        Dim owner = Guid.NewGuid, monday = Guid.NewGuid
+        db.Sql("INSERT INTO tbl_md_worktime (Id, Id_owner, Sequence, Worktime_from, Worktime_to, Worktime_summary_output, Breaktime_summary_output) VALUES (@p0, @p1, 1, '07:00', '16:00', '08:00', '01:00')", monday, owner)
+        db.Sql("INSERT INTO tbl_md_worktime (Id, Id_owner, Sequence, Worktime_from, Worktime_to, Worktime_summary_output) VALUES (@p0, @p1, 0, '12:00', '13:00', '01:00')", Guid.NewGuid, monday)
+        Dim day = Assert.Single(Week(owner))
+        Assert.False(day.puf_getChangestate())
+        day.Worktime_to = "17:00"
+        Assert.Equal(540, day.Worktime_summary)
+        day.List_Break(0).Worktime_to = "12:30"
+        Assert.Equal(570, day.Worktime_summary)
+        day.pus_Add_Break()
+        day.List_Break(1).Worktime_from = "15:00"
+        day.List_Break(1).Worktime_to = "15:10"
+        Assert.Equal(40, day.Breaktime_summary)
+        Assert.Equal(560, day.Worktime_summary)
+    End Sub
+
+    <Fact>
     Public Sub G12_removed_break_is_deleted_and_models_set_the_calculation()
         Dim owner = Guid.NewGuid
         Dim days = Week(owner)

@@ -633,10 +633,14 @@ Partial Public Class timetracking
                         ' the workday id. Reusing the filter with each element's id loads that
                         ' workday's breaks.
                         lst_VWr(0).value = element.Id
-                        ' Accepting changes right after loading keeps the loaded values from
-                        ' counting as pending changes on the next save.
-                        element.pus_AcceptChanges()
                         global_variables.cls_database_global.pus_fill_class(element.List_Break, "tbl_md_worktime", Nothing, lst_VWr, Nothing, Nothing, True)
+                        ' The loaded row and its breaks get the passed type and models, as new rows do.
+                        element.pus_SetWorkingTimeType(WorktimeType)
+                        element.pus_SetWorkingTimeModel(WorktimeModel)
+                        element.pus_SetBreakTimeModel(BreaktimeModel)
+                        ' Accepting changes after loading keeps the loaded values from counting as
+                        ' pending changes on the next save.
+                        element.pus_AcceptChanges()
                         For Each break In element.List_Break
                             ' Each break is observed by its workday, just like the breaks created
                             ' in the copy method.
