@@ -268,6 +268,18 @@ Public Class TimeBookingTests
     End Sub
 
     <Fact>
+    Public Sub G14_month_model_target_of_more_than_99_hours_loads()
+        Dim owner = Guid.NewGuid
+        db.Sql("INSERT INTO tbl_md_worktime_configuration (Id, Id_owner, Worktime_week, Worktime_month, Worktime_shift, Worktime_fixed, Breaktime_fixed, Worktime_month_summary, Worktime_month_summary_output) VALUES (@p0, @p1, 0, 1, 0, 1, 1, 9630, '160:30')", Guid.NewGuid, owner)
+        Dim month As New WC
+        ' A refused time text shows a message box, which would block the test: it then fails by time.
+        Assert.True(Task.Run(Sub() month.pus_Fill(owner)).Wait(30000), "pus_Fill asked")
+        Assert.Equal(WC.Worktime_Type.Worktime_Month, month.puf_Worktime_Type)
+        Assert.Equal(9630, month.Worktime_month_summary)
+        Assert.Equal("160:30", month.Worktime_month_summary_output)
+    End Sub
+
+    <Fact>
     Public Sub G15_time_calculation_configuration_created_then_saved()
         Dim client = Guid.NewGuid, location = Guid.NewGuid
         Dim config As New TT.cls_timecalculation_configuration

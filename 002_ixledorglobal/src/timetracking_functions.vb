@@ -54,7 +54,8 @@ Public Class timetracking_functions
                     newValue = newValue.Insert(2, ":")
                 ElseIf newValue.Length = 5 And newValue.IndexOf(":") = -1 Then
                     Throw New Exception("Ungültiges Zeitformat. (Gültige Eingaben sind 'hh:mm' oder 'hhmm')")
-                ElseIf newValue.Length > 5 Then
+                ElseIf newValue.Length > 5 And newValue.IndexOf(":") <> newValue.Length - 3 Then
+                    ' Longer text passes only as more hour digits before ":mm", such as "160:30".
                     Throw New Exception("Ungültiges Zeitformat. (Gültige Eingaben sind 'hh:mm' oder 'hhmm')")
                 End If
             End If
