@@ -162,6 +162,24 @@ Public Class TimeBookingTests
     End Sub
 
     <Fact>
+    Public Sub G12_loaded_row_and_its_breaks_recalculate_on_edit()
+        Dim owner = Guid.NewGuid, monday = Guid.NewGuid
+        db.Sql("INSERT INTO tbl_md_worktime (Id, Id_owner, Sequence, Worktime_from, Worktime_to, Worktime_summary_output, Breaktime_summary_output) VALUES (@p0, @p1, 1, '07:00', '16:00', '08:00', '01:00')", monday, owner)
+        db.Sql("INSERT INTO tbl_md_worktime (Id, Id_owner, Sequence, Worktime_from, Worktime_to, Worktime_summary_output) VALUES (@p0, @p1, 0, '12:00', '13:00', '01:00')", Guid.NewGuid, monday)
+        Dim day = Assert.Single(Week(owner))
+        Assert.False(day.puf_getChangestate())
+        day.Worktime_to = "17:00"
+        Assert.Equal(540, day.Worktime_summary)
+        day.List_Break(0).Worktime_to = "12:30"
+        Assert.Equal(570, day.Worktime_summary)
+        day.pus_Add_Break()
+        day.List_Break(1).Worktime_from = "15:00"
+        day.List_Break(1).Worktime_to = "15:10"
+        Assert.Equal(40, day.Breaktime_summary)
+        Assert.Equal(560, day.Worktime_summary)
+    End Sub
+
+    <Fact>
     Public Sub G12_removed_break_is_deleted_and_models_set_the_calculation()
         Dim owner = Guid.NewGuid
         Dim days = Week(owner)
@@ -233,6 +251,18 @@ Public Class TimeBookingTests
         Assert.Equal(WC.Worktime_Model.Worktime_Variable, stored.puf_Worktime_Model)
         Assert.Equal(WC.Worktime_Model.Breaktime_Fixed, stored.puf_Breaktime_Model)
         Assert.True(stored.Planning)
+    End Sub
+
+    <Fact>
+    Public Sub G14_month_model_target_of_more_than_99_hours_loads()
+        Dim owner = Guid.NewGuid
+        db.Sql("INSERT INTO tbl_md_worktime_configuration (Id, Id_owner, Worktime_week, Worktime_month, Worktime_shift, Worktime_fixed, Breaktime_fixed, Worktime_month_summary, Worktime_month_summary_output) VALUES (@p0, @p1, 0, 1, 0, 1, 1, 9630, '160:30')", Guid.NewGuid, owner)
+        Dim month As New WC
+        ' A refused time text shows a message box, which would block the test: it then fails by time.
+        Assert.True(Task.Run(Sub() month.pus_Fill(owner)).Wait(30000), "pus_Fill asked")
+        Assert.Equal(WC.Worktime_Type.Worktime_Month, month.puf_Worktime_Type)
+        Assert.Equal(9630, month.Worktime_month_summary)
+        Assert.Equal("160:30", month.Worktime_month_summary_output)
     End Sub
 
     <Fact>
