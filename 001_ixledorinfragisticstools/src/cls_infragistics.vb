@@ -640,7 +640,7 @@ Public Class cls_infragistics
     On Error Resume Next
     If _field IsNot Nothing Then
       _grid.DisplayLayout.Bands(_band).Columns(_field).Header.Caption = _field_caption
-      _grid.DisplayLayout.Bands(_band).Columns(_field).ExcludeFromColumnChooser = _field_exclude
+      _grid.DisplayLayout.Bands(_band).Columns(_field).ExcludeFromColumnChooser = If(_field_exclude, Win.UltraWinGrid.ExcludeFromColumnChooser.True, Win.UltraWinGrid.ExcludeFromColumnChooser.False)
     End If
     If _default_hide Then
       Dim columnEnum As Global.Infragistics.Win.UltraWinGrid.ColumnEnumerator = _grid.DisplayLayout.Bands(_band).Columns.GetEnumerator
@@ -651,11 +651,11 @@ Public Class cls_infragistics
             Or Strings.Left(column.Header.Caption, 4).ToUpper = "XID_" Or column.Header.Caption.ToUpper = "XGUID" Or Strings.Left(column.Header.Caption, 6).ToUpper = "XGUID_" _
             Or Strings.Left(column.Header.Caption, 4).ToUpper = "CLS_" Or Strings.Left(column.Header.Caption, 4).ToUpper = "RTF_" Or Strings.Left(column.Header.Caption, 8).ToUpper = "PASSWORD" Then
           column.Hidden = True
-          column.ExcludeFromColumnChooser = _default_exclude
+          column.ExcludeFromColumnChooser = If(_default_exclude, Win.UltraWinGrid.ExcludeFromColumnChooser.True, Win.UltraWinGrid.ExcludeFromColumnChooser.False)
         ElseIf Strings.Left(column.Header.Caption, 2).ToUpper = "X_" Then
           If _hide_x_field Then
             column.Hidden = True
-            column.ExcludeFromColumnChooser = _default_exclude
+            column.ExcludeFromColumnChooser = If(_default_exclude, Win.UltraWinGrid.ExcludeFromColumnChooser.True, Win.UltraWinGrid.ExcludeFromColumnChooser.False)
           End If
         End If
       Loop

@@ -60,14 +60,10 @@ Namespace Infragistics.Win.UltraWinGrid
     OutlookGroupBy = 2
   End Enum
 
-  ''' <summary>
-  ''' True and False carry the values Visual Basic gives the Booleans (-1 and 0), because
-  ''' cls_infragistics.puss_ultragrid_field_hide assigns a Boolean to this property.
-  ''' </summary>
   Public Enum ExcludeFromColumnChooser
-    [True] = -1
-    [False] = 0
-    [Default] = 1
+    [Default]
+    [True]
+    [False]
   End Enum
 
   ''' <summary>
