@@ -61,16 +61,14 @@ Public Class toolbar
                                                     ' Bytes that are not a readable image make
                                                     ' FromStream throw, which ends the build with
                                                     ' earlier tabs and tools already added.
-                                                    Using msa = New IO.MemoryStream(itemTool.Image_large)
-                                                        bbtona.SharedProps.AppearancesLarge.Appearance.Image = Drawing.Image.FromStream(msa)
-                                                    End Using
+                                                    Dim msa = New IO.MemoryStream(itemTool.Image_large)
+                                                    bbtona.SharedProps.AppearancesLarge.Appearance.Image = Drawing.Image.FromStream(msa)
                                                 End If
 
                                                 'small image
                                                 If itemTool.Image_small IsNot Nothing Then
-                                                    Using msa = New IO.MemoryStream(itemTool.Image_small)
-                                                        bbtona.SharedProps.AppearancesSmall.Appearance.Image = Drawing.Image.FromStream(msa)
-                                                    End Using
+                                                    Dim msa = New IO.MemoryStream(itemTool.Image_small)
+                                                    bbtona.SharedProps.AppearancesSmall.Appearance.Image = Drawing.Image.FromStream(msa)
                                                 End If
 
                                                 'preferred size on ribbon
