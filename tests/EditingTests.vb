@@ -118,6 +118,14 @@ Public Class EditingTests
         End Using
         Assert.Equal({"Name|Alt|Neu|test|cls_values|tbl_sys_values", "Number_worth|1|2|test|cls_values|tbl_sys_values"},
                      log.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+        ' Every row of a receipt carries its receipt number.
+        id = Guid.NewGuid
+        db.Sql("INSERT INTO tbl_td_offer (id, receipt_number, name) VALUES (@p0, 'AN-7', 'Alt')", id)
+        Dim receipt As New ixledor.global.data.transactiondata.cls_receipt
+        receipt.pus_fill(id, "tbl_td_offer", "tbl_td_offer_position")
+        receipt.name = "Neu"
+        Call New SystemLogging(Of ixledor.global.data.transactiondata.cls_receipt)().LogChanges(receipt, id)
+        Assert.Equal("name|AN-7", String.Join("|", db.Sql("SELECT Property FROM tblSysLogging WHERE ChangedId = @p0", id), db.Sql("SELECT Receipt FROM tblSysLogging WHERE ChangedId = @p0", id)))
     End Sub
 
     <Fact>

@@ -27,9 +27,15 @@ Public Class SystemLogging(Of T As {cls_functions, New})
             variables.cls_database_global.LoadClass(ClsOld, ClsNew.dataTable, LoadClassId, Nothing, Nothing, Nothing, False)
 
             'check dif and save change
+            ' The receipt number and position are read once before the loop, so every row carries
+            ' them.
+            Dim receipt_number As String = Nothing
+            Dim pos As String = Nothing
             For Each Property_ As PropertyInfo In ClsNew.GetType.GetProperties
-                Dim receipt_number As String = Nothing
-                Dim pos As String = Nothing
+                If Property_.Name = "receipt_number" Then receipt_number = Property_.GetValue(ClsNew)
+                If Property_.Name = "pos" Then pos = Property_.GetValue(ClsNew)
+            Next
+            For Each Property_ As PropertyInfo In ClsNew.GetType.GetProperties
 
                 ' The names of OldVal and NewVal are swapped, and so is the order of the first
                 ' two value parameters of ClsSystemLogging.New. Together they store the form
@@ -37,11 +43,6 @@ Public Class SystemLogging(Of T As {cls_functions, New})
                 ' them inverts the log.
                 Dim OldVal As Object = Property_.GetValue(ClsNew)
                 Dim NewVal As Object = Property_.GetValue(ClsOld)
-
-                ' Both are reset on each pass, so they are only set on the row for the
-                ' receipt_number or pos property itself.
-                If Property_.Name = "receipt_number" Then receipt_number = Property_.GetValue(ClsNew)
-                If Property_.Name = "pos" Then pos = Property_.GetValue(ClsNew)
 
                 If OldVal <> NewVal Then
                     'change detected
