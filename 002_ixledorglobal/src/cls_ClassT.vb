@@ -232,7 +232,9 @@ Public Class ClassT
                     If DataType = ListDataType.DataClass Then
                         DataItem.Clear(PK)
                     ElseIf DataType = ListDataType.DataList Then
+                        DataListIndex = -1
                         DataBindingSource.RemoveCurrent()
+                        DataListIndex = DataBindingSource.Position
                     End If
                 End If
             Catch ex As Exception
@@ -326,7 +328,7 @@ Public Class ClassT
                     If DataType = ListDataType.DataList AndAlso LastResult = DialogResult.Yes Then
                         If Not TmpT Is Nothing AndAlso TmpT.isChanged = False Then
                             TmpT = New T
-                            TmpT = DataBindingSource.Current
+                            TmpT = DataBindingSource.Item(DataListIndex)
                         End If
                         LastResult = SaveItem(True, DataListIndex)
                         If LastResult = DialogResult.Cancel Then
