@@ -317,6 +317,7 @@ Partial Public Class timetracking
             Get
                 ' Returns the id without its padding, e.g. "07" becomes "7".
                 Dim id = _deviceId.TrimStart("0")
+                If id = "" Then id = "0"
                 Return id
             End Get
         End Property
@@ -337,6 +338,7 @@ Partial Public Class timetracking
             Try
                 ' A new TcpClient is made on every open, because a closed TcpClient cannot connect
                 ' again.
+                _tcpClient.Close()
                 _tcpClient = New System.Net.Sockets.TcpClient()
                 _tcpClient.Connect(_remoteAddress)
 
