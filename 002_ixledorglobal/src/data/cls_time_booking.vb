@@ -23,28 +23,30 @@ Partial Public Class timetracking
                     Dim list_personalstamm As New List(Of cls_time_booking)
                     Dim lst_item_filter As New List(Of cls_item_value)
                     Dim list_fields As New List(Of String)
-                    ' The delete runs on its own connection and completes before any booking is
-                    ' loaded or saved.
-                    prss_delete_personalstamm(dateFrom, dateTo)
+                    ' Bookings are loaded and converted before the delete, so a failure there leaves
+                    ' the rows in place. The delete runs on its own connection and completes before
+                    ' the rows are saved.
                     ' Both bounds are inclusive, matching the >= and <= of the delete.
                     lst_item_filter.Add(New cls_item_value With {.item = "Date", .value = dateFrom, .Operator = cls_item_value.Operator_Type.bigger_equal})
                     lst_item_filter.Add(New cls_item_value With {.item = "Date", .value = dateTo, .Operator = cls_item_value.Operator_Type.smaller_equal})
                     list_fields.Add("Start_Output")
                     list_fields.Add("End_Output")
                     cls_database_global.pus_fill_class(Of cls_time_booking)(list_personalstamm, cls_time_booking.con_Table, list_fields, lst_item_filter, Nothing, Nothing, True)
+                    For Each obj_staff As cls_time_booking In list_personalstamm
+                        Dim objTmp As cls_personalstamm = obj_staff.To_cls_Personalstamm
+                        ' Bookings that To_cls_Personalstamm returns as Nothing are skipped.
+                        If objTmp IsNot Nothing Then local_list_personalstamm.Add(objTmp)
+                    Next
+                    prss_delete_personalstamm(dateFrom, dateTo)
                     ' The filter list is reused for the saves as a single ID item whose value is
                     ' replaced for each record.
                     lst_item_filter.Clear()
                     lst_item_filter.Add(New cls_item_value With {.item = "ID"})
-                    For Each obj_staff As cls_time_booking In list_personalstamm
-                        Dim objTmp As cls_personalstamm = obj_staff.To_cls_Personalstamm
-                        ' Bookings that To_cls_Personalstamm returns as Nothing are skipped.
-                        If objTmp IsNot Nothing Then
-                            lst_item_filter(0).value = objTmp.ID
-                            ' Every row is flagged new, as the span was emptied above.
-                            objTmp.isNew = True
-                            cls_database_global.pus_save_class(Of cls_personalstamm)(objTmp, "tbl_bd_schichtplan", Nothing, lst_item_filter, False)
-                        End If
+                    For Each objTmp As cls_personalstamm In local_list_personalstamm
+                        lst_item_filter(0).value = objTmp.ID
+                        ' Every row is flagged new, as the span was emptied above.
+                        objTmp.isNew = True
+                        cls_database_global.pus_save_class(Of cls_personalstamm)(objTmp, "tbl_bd_schichtplan", Nothing, lst_item_filter, False)
                     Next
                 Catch ex As Exception
                     Throw ex
