@@ -137,6 +137,14 @@ Public Class TimeCalculationTests
         tb = TT.cls_time_booking.pusf_get_timebooking(emp, day.AddDays(1))
         Assert.Equal("-,True,480,0", String.Join(",", Result(emp, day.AddDays(1)).Substring(0, 6), tb.Sick_minute, tb.Target_Time_Minute))
         Assert.Null(Protocol(emp, day))
+        ' Half a sick day with four hours worked, and no worktime set in the model: the sick time is
+        ' the rest of the regular daily worktime (8 hours).
+        emp = Employee(8115)
+        db.Sql("UPDATE tbl_md_worktime SET Worktime_summary = 0 WHERE Id_owner = @p0", emp)
+        WorkDay(emp, day, ShiftValue("K", 2), "08:00", "12:00")
+        db.Sql("UPDATE tbl_td_shiftshedule SET Work = 0, Work_minute = 0, Sick = 0.5, Sick_minute = 240 WHERE Id_employee = @p0", emp)
+        TT.cls_time_calculation.puss_calculate_time_for_datespan(day, day, Config, False)
+        Assert.Equal(240, TT.cls_time_booking.pusf_get_timebooking(emp, day).Sick_minute)
     End Sub
 
     <Fact>

@@ -169,9 +169,9 @@ Partial Public Class timetracking
                     If shiftworth.Sick > 0 Then
                         ' When some work was booked, sick time is the rest of the planned
                         ' worktime. Example: 480 planned and 300 worked give 180. This uses
-                        ' Worktime_summary, not the fallback target.
+                        ' the daily target, including the fallback.
                         If shiftworth.cls_timebookings.Work_minute > 0 Then
-                            .Sick_minute = .Worktime_summary - .Work_minute
+                            .Sick_minute = int_worktime_current - .Work_minute
                         Else
                             .Sick_minute = shiftworth.Sick * int_worktime_current
                         End If
@@ -187,7 +187,7 @@ Partial Public Class timetracking
                     End If
                     If shiftworth.Shorttime > 0 Then
                         If shiftworth.cls_timebookings.Work_minute > 0 Then
-                            .Shorttime_Minute = .Worktime_summary - .Work_minute
+                            .Shorttime_Minute = int_worktime_current - .Work_minute
                         Else
                             .Shorttime_Minute = shiftworth.Shorttime * int_worktime_current
                         End If
