@@ -131,13 +131,14 @@ Public Class ShiftscheduleTests
     Public Sub G3_absence_and_empty_selection_reset_the_booking_window()
         Dim emp = NewEmployee(), worktime = AddMondayWorktime(emp)
         Dim day As New TT.Shiftshedule_Worth With {.Id = Guid.NewGuid, .Id_employee = emp, .Date = #4/15/2024#}
-        day.cls_timebookings = New TT.cls_time_booking(True) With {.Id_employee = emp, .Date = #4/15/2024#, .Worktime_from = "08:00"}
+        day.cls_timebookings = New TT.cls_time_booking(True) With {.Id_employee = emp, .Date = #4/15/2024#, .Worktime_from = "08:00", .Breaktime_summary = 30}
         day.pus_set_selected_values(New List(Of system_config.cls_values) From {Value(2, 0, 1D)}, New TT.cls_timecalculation_configuration, True)
         Assert.Equal(1D, day.Sick)
         Assert.Equal(480, day.Sick_minute)
         Assert.Equal(0D, day.Work)
         Assert.Equal(worktime, day.Id_worktime)
         Assert.Equal("00:00", day.cls_timebookings.Worktime_from)
+        Assert.Equal(0, day.cls_timebookings.Breaktime_summary)
         day.Id_worktime = Guid.Empty
         day.pus_set_selected_values(New List(Of system_config.cls_values), New TT.cls_timecalculation_configuration, True)
         Assert.Equal(0D, day.Sick)

@@ -187,12 +187,13 @@ Partial Public Class timetracking
                     Me.List_Shiftshedule_Worth.Add(cls_Shiftshedule_Worth)
                     Dim list_Primary = New List(Of database.cls_item_value)
                     list_Primary.Add(New database.cls_item_value With {.item = "id", .value = cls_Shiftshedule_Worth.Id})
-                    ' If this save throws, the exception is discarded, and the entry stays in the
-                    ' list and is still accepted below.
+                    ' If this save throws, the entry is removed from the list and the exception is
+                    ' passed on.
                     Try
                         variables.cls_database_global.pus_save_class(Of Shiftshedule_Worth)(cls_Shiftshedule_Worth, "tbl_td_shiftshedule", Nothing, list_Primary)
                     Catch ex As Exception
-
+                        Me.List_Shiftshedule_Worth.Remove(cls_Shiftshedule_Worth)
+                        Throw
                     End Try
                     ' Accepting here makes the new, saved entry report no changes to
                     ' puf_getChangestate.
@@ -589,7 +590,7 @@ Partial Public Class timetracking
                             variables.cls_database_global.pus_fill_class(Of cls_time_booking)(cls_shiftshedule_worth.cls_timebookings, "tbl_td_time_bookings", lst_Output_Fields, list_IDs)
                         End If
                     Catch ex As Exception
-
+                        Throw
                     End Try
 
 
@@ -764,6 +765,7 @@ Partial Public Class timetracking
                             .Bookingtime_from = default_timestring
                             .Bookingtime_to = default_timestring
                             .Bookingtime_nextday = False
+                            .Breaktime_summary = 0
                         End If
 
                     End With
