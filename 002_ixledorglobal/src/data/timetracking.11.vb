@@ -34,9 +34,9 @@ Partial Public Class timetracking
 
                 'kijk in de describing staistik 
                 Dim ls_shiftshedule As New Shiftshedule
-                ' CDate parses with the current culture, and these strings are written day first.
+                ' The dates are built from their parts, so the current culture does not matter.
                 ' The plan is meant to cover 1 January to 31 December of the requested year.
-                Call ls_shiftshedule.pus_Fill(CDate("01.01." & year.ToString), CDate("31.12." & year.ToString), Nothing)
+                Call ls_shiftshedule.pus_Fill(New Date(year, 1, 1), New Date(year, 12, 31), Nothing)
 
                 Dim cmd As New SqlClient.SqlCommand
                 Dim query As String
@@ -157,12 +157,11 @@ Partial Public Class timetracking
                                                         ' counts as booked once Now has passed that entry's
                                                         ' time value.
                                                         If sh.Date < Now() Then
-                                                            ' If the booked worktime is zero, the raw booked
-                                                            ' sick value is added unscaled, which avoids
-                                                            ' dividing by zero. The month total can then mix
-                                                            ' shares of a day with raw booked amounts.
+                                                            ' If the booked worktime is zero, the planned sick
+                                                            ' share is added instead, which avoids dividing by
+                                                            ' zero and keeps the month total in shares of a day.
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .January += sh.cls_timebookings.Sick
+                                                                .January += sh.Sick
                                                             Else
                                                                 ' Booked sick time is turned into a share of the
                                                                 ' booked worktime. For example, Sick 4 with
@@ -188,7 +187,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .February += sh.cls_timebookings.Sick
+                                                                .February += sh.Sick
                                                             Else
                                                                 .February += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -208,7 +207,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .March += sh.cls_timebookings.Sick
+                                                                .March += sh.Sick
                                                             Else
                                                                 .March += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -228,7 +227,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .April += sh.cls_timebookings.Sick
+                                                                .April += sh.Sick
                                                             Else
                                                                 .April += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -248,7 +247,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .May += sh.cls_timebookings.Sick
+                                                                .May += sh.Sick
                                                             Else
                                                                 .May += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -268,7 +267,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .June += sh.cls_timebookings.Sick
+                                                                .June += sh.Sick
                                                             Else
                                                                 .June += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -288,7 +287,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .July += sh.cls_timebookings.Sick
+                                                                .July += sh.Sick
                                                             Else
                                                                 .July += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -308,7 +307,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .August += sh.cls_timebookings.Sick
+                                                                .August += sh.Sick
                                                             Else
                                                                 .August += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -328,7 +327,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .September += sh.cls_timebookings.Sick
+                                                                .September += sh.Sick
                                                             Else
                                                                 .September += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -348,7 +347,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .October += sh.cls_timebookings.Sick
+                                                                .October += sh.Sick
                                                             Else
                                                                 .October += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -368,7 +367,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .November += sh.cls_timebookings.Sick
+                                                                .November += sh.Sick
                                                             Else
                                                                 .November += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
@@ -388,7 +387,7 @@ Partial Public Class timetracking
                                                     ElseIf shifttype = shifttype.sick Then
                                                         If sh.Date < Now() Then
                                                             If sh.cls_timebookings.Worktime_Summary_Decimal = 0 OrElse sh.cls_timebookings.Worktime_Summary_Decimal = 0 Then
-                                                                .December += sh.cls_timebookings.Sick
+                                                                .December += sh.Sick
                                                             Else
                                                                 .December += (sh.cls_timebookings.Sick / sh.cls_timebookings.Worktime_Summary_Decimal)
                                                             End If
