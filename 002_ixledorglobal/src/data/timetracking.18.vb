@@ -344,17 +344,18 @@ Partial Public Class timetracking
                             .day_31_g = ConvertToRbg(.Day_31_color).G
                             .day_31_b = ConvertToRbg(.Day_31_color).B
                     End Select
-                    ' Day slots past date_to.Day are set to "(NULL)" text on every call. Only the
-                    ' code text changes; color, week number and RGB parts keep their values. For
-                    ' example, date_to 28.02 marks days 29 to 31, and date_to 30.04 marks only day
-                    ' 31. The check uses the day of date_to, not the length of this row's month.
-                    If date_to.Day < 31 Then
+                    ' Day slots past the last day of this row's month are set to "(NULL)" text on
+                    ' every call. Only the code text changes; color, week number and RGB parts keep
+                    ' their values. For example, a row for February 2023 marks days 29 to 31, and an
+                    ' April row marks only day 31. The check uses the length of this row's month,
+                    ' not the day of date_to.
+                    If Date.DaysInMonth(.Year, .Month) < 31 Then
                         .Day_31 = "(NULL)"
                     End If
-                    If date_to.Day < 30 Then
+                    If Date.DaysInMonth(.Year, .Month) < 30 Then
                         .Day_30 = "(NULL)"
                     End If
-                    If date_to.Day < 29 Then
+                    If Date.DaysInMonth(.Year, .Month) < 29 Then
                         .Day_29 = "(NULL)"
                     End If
                 End With
