@@ -1156,7 +1156,7 @@ Partial Public Class timetracking
                 ' happens even when Manual_calculation is True, so assigning it replaces a
                 ' manually entered Work value.
                 Me.prs_Property_Changed(Me._working_time, value, NameOf(Me.Working_time))
-                Me.prs_Property_Changed(Me._work_minute, value, NameOf(Me.Working_time))
+                Me.prs_Property_Changed(Me._work_minute, value, NameOf(Me.Work_minute))
                 ' For example, 480 minutes of working time gives Work = 8 after conversion.
                 Me._work = timetracking_functions.pusf_convert_minute_to_decimal(value)
             End Set
