@@ -107,9 +107,9 @@ Partial Public Class timetracking
             Set(ByVal value As System.DateTime)
                 If value <> _datetime Then
                     prs_Property_Changed(_datetime, value, "Datetime")
-                    ' The time is parsed from the culture-dependent long time string. _date keeps
+                    ' The time is taken from the hours, minutes and seconds of the value. _date keeps
                     ' the full value, including the time part.
-                    _time = TimeSpan.Parse(_datetime.ToLongTimeString)
+                    _time = New TimeSpan(_datetime.Hour, _datetime.Minute, _datetime.Second)
                     _date = _datetime
                 End If
             End Set
