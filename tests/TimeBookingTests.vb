@@ -159,6 +159,11 @@ Public Class TimeBookingTests
         Assert.Equal(480, friday.Worktime_summary)
         Assert.Equal(30, Assert.Single(friday.List_Break).Worktime_summary)
         Assert.False(friday.puf_getChangestate())
+        ' Breaks copied from a template of variable worktime keep the break model and recalculate.
+        monday.pus_SetWorkingTimeModel(WC.Worktime_Model.Worktime_Variable)
+        TT.cls_worktime.puss_Copy_From_Monday_To_Friday(Nothing, days, monday)
+        days(4).List_Break(0).Worktime_to = "12:45"
+        Assert.Equal(45, days(4).List_Break(0).Worktime_summary)
     End Sub
 
     <Fact>
@@ -201,6 +206,13 @@ Public Class TimeBookingTests
         night.pus_SetWorkingTimeModel(WC.Worktime_Model.Worktime_Variable)
         night.Worktime_to = "07:00"
         Assert.Equal(480, night.Worktime_summary)
+        ' A break entered under the variable break model is recalculated when the model turns fixed.
+        night.pus_SetBreakTimeModel(WC.Worktime_Model.Breaktime_Variable)
+        night.pus_Add_Break()
+        night.List_Break(0).Worktime_from = "03:00"
+        night.List_Break(0).Worktime_to = "03:30"
+        night.pus_SetBreakTimeModel(WC.Worktime_Model.Breaktime_Fixed)
+        Assert.Equal(30, night.List_Break(0).Worktime_summary)
     End Sub
 
     <Fact>

@@ -412,8 +412,8 @@ Partial Public Class timetracking
                 If (_worktime_from IsNot Nothing And _worktime_to IsNot Nothing) AndAlso ((_workingtimemodel = cls_worktime_configuration.Worktime_Model.Worktime_Fixed And _breaktimemodel = cls_worktime_configuration.Worktime_Model.Breaktime_Fixed) Or (_workingtimemodel = cls_worktime_configuration.Worktime_Model.Breaktime_Fixed And _breaktimemodel = cls_worktime_configuration.Worktime_Model.Breaktime_Fixed)) Then
                     Dim fromTime As TimeSpan = TimeSpan.Parse(_worktime_from)
                     Dim toTime As TimeSpan = TimeSpan.Parse(_worktime_to)
-                    Dim fromDate As Date = "01.01.2016"
-                    Dim toDate As Date = "02.01.2016"
+                    Dim fromDate As Date = New Date(2016, 1, 1)
+                    Dim toDate As Date = New Date(2016, 1, 2)
 
                     Dim fromDateTime As Date
                     Dim toDateTime As Date
@@ -489,12 +489,13 @@ Partial Public Class timetracking
                 _breaktimemodel = BreakTimeModel
                 For Each break In List_Break
                     ' Both models are set to the break model so that the break's own calculation
-                    ' takes the break-fixed branch. pus_calculate runs once per break and does not
-                    ' run at all when there are no breaks.
+                    ' takes the break-fixed branch. Each break is recalculated, then the owner's
+                    ' pus_calculate runs once and does not run at all when there are no breaks.
                     break._workingtimemodel = _breaktimemodel
                     break._breaktimemodel = _breaktimemodel
-                    pus_calculate()
+                    break.pus_calculate()
                 Next
+                If List_Break.Count > 0 Then pus_calculate()
             Catch ex As Exception
                 Throw ex
             End Try
@@ -540,7 +541,7 @@ Partial Public Class timetracking
                                     ' pus_SetWorkingTimeModel recalculates, and the calculation
                                     ' needs both models.
                                     .pus_SetBreakTimeModel(TemplateClass._breaktimemodel)
-                                    .pus_SetWorkingTimeModel(TemplateClass._workingtimemodel)
+                                    .pus_SetWorkingTimeModel(TemplateClass._breaktimemodel)
                                     .pus_SetWorkingTimeType(TemplateClass._workingtimetype)
                                     ' Each copied break gets a fresh id owned by the target
                                     ' workday, so no rows are shared with the template.
