@@ -321,8 +321,8 @@ Partial Public Class timetracking
 
     End Sub
     ''' <summary>
-    ''' Fields are set directly, so the setters' side effects on sibling flags and on the type and
-    ''' model values do not run here.
+    ''' Fields are set directly, so the setters' side effects on sibling flags do not run here; the
+    ''' break-time model is assigned explicitly to match the flag.
     ''' </summary>
     Public Sub New(ByVal idOwner As Guid)
       _id = Guid.NewGuid
@@ -330,6 +330,7 @@ Partial Public Class timetracking
       prs_Property_Changed(_worktime_week, True)
       prs_Property_Changed(_worktime_fixed, True)
       prs_Property_Changed(_breaktime_fixed, True)
+      _breaktime_model = Worktime_Model.Breaktime_Fixed
     End Sub
     Public Function puf_Worktime_Type() As Worktime_Type
       Return _worktime_type
