@@ -119,12 +119,15 @@ Public Class StatisticsTests
         Dim s = Staff("I12")
         db.Sql("UPDATE tbl_md_employee_yearworth SET lzk2 = 3 WHERE id_employee = @p0", s.a)
         db.InsertRow("tbl_td_employee_lzk", "Id", Guid.NewGuid, "IdEmployee", s.a, "DateTime", #5/2/2018#, "TimeBooking", 4D)
+        db.InsertRow("tbl_td_employee_lzk", "Id", Guid.NewGuid, "IdEmployee", s.b, "DateTime", #6/15/2018 8:00#, "TimeBooking", 2D)
         Dim rows = Two(TT.cls_statistic_comparison.pusf_fill_statistic_comparison(DatabaseFixture.id_client, DatabaseFixture.id_location, #6/15/2018 10:00#, 2018, Guid.Empty, TimecalculationConfig()), Function(r) r.Id_employee, s)
         Dim a = rows(0), b = rows(1)
         ' As of 15 June: 1.5 days taken, 2 planned; overtime 1.5 booked + 2 by hand - 3 paid out.
         Assert.Equal({1.5D, 2D, 28D, 10D, 10D, 3D, 0.5D, 4D, 1.5D}, {a.year_taken_holiday, a.year_planned_holiday, a.year_holiday_claim, a.year_remaining_holiday,
                      a.year_overtime_before, a.year_overtime2_before, a.year_overtime, a.year_overtime2, a.year_sick})
         Assert.Equal({2D, 0D, 30D, -2D, 1.5D, 1D}, {b.year_taken_holiday, b.year_planned_holiday, b.year_holiday_claim, b.year_overtime_before, b.year_overtime, b.year_sick})
+        ' An entry on the end day counts whatever its time of day.
+        Assert.Equal(2D, b.year_overtime2)
     End Sub
 
     <Fact>

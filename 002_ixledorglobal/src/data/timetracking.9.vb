@@ -399,11 +399,11 @@ Partial Public Class timetracking
 
         Private Shared Function prsf_fill_overtime2_decimal(id_employee As Guid, start_date As Date, end_date As Date) As Decimal
             Try
-                Dim cmd As New SqlCommand("SELECT SUM(TimeBooking) FROM tbl_td_employee_lzk WHERE DateTime >= @DateFrom AND DateTime <= @DateTo AND IdEmployee = @Id")
-                ' Both bounds are cut to midnight. If DateTime carries a time of day, an entry on
-                ' the end day counts only when it is stamped exactly at midnight.
+                Dim cmd As New SqlCommand("SELECT SUM(TimeBooking) FROM tbl_td_employee_lzk WHERE DateTime >= @DateFrom AND DateTime < @DateTo AND IdEmployee = @Id")
+                ' Both bounds are cut to midnight, and the end bound is the exclusive start of the
+                ' following day, so every entry on the end day counts whatever its time of day.
                 cmd.Parameters.AddWithValue("DateFrom", CDate(start_date.ToShortDateString))
-                cmd.Parameters.AddWithValue("DateTo", CDate(end_date.ToShortDateString))
+                cmd.Parameters.AddWithValue("DateTo", CDate(end_date.ToShortDateString).AddDays(1))
                 cmd.Parameters.AddWithValue("Id", id_employee)
                 Return variables.cls_database_global.puf_get_scalar(Of Decimal)(cmd)
             Catch ex As Exception
