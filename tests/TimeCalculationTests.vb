@@ -171,6 +171,22 @@ Public Class TimeCalculationTests
         ' A day without stamps is absent (11) only, with no break check.
         Assert.Equal("11,False,0,0", Result(emp, day.AddDays(2)))
         Assert.Equal(1, db.Sql("SELECT COUNT(*) FROM tbl_sys_timetracking_protocol WHERE Id_employee = @p0 AND Timebooking_date = @p1", emp, day.AddDays(2)))
+        ' A night shift (Thursday 18:00 to 06:00) whose break is booked inside the planned 22:00-22:30 keeps
+        ' that break and gets no automatic one.
+        Dim night = Guid.NewGuid, wt = Guid.NewGuid, thursday = day.AddDays(3)
+        db.Sql("INSERT INTO tbl_md_employee (id, Number, Name, Firstname, Regular_worktime_day, Inactive) VALUES (@p0, 8116, 'Huber', 'Anna', 8, 0)", night)
+        db.Sql(WorktimeRow, wt, night, 4, 0, "17:00", "07:00", "18:00", "06:00", 690, "11:30", 30, "00:30")
+        db.Sql(WorktimeRow, Guid.NewGuid, wt, 0, 2, "22:00", "22:30", "22:00", "22:30", 30, "00:30", 0, "00:00")
+        db.Sql("UPDATE tbl_md_worktime SET Bookingtime_nextday = 1, Worktime_nextday = 1 WHERE Id = @p0", wt)
+        Dim b4 = WorkDay(night, thursday, f, "18:00", "22:05/8", "22:25/8")
+        db.Sql("INSERT INTO tbl_td_timerecords (Id, Id_employee, Id_Timebooking, Date, Time, State, Datetime, Type, booking_datetime, Inactive) VALUES (@p0, @p1, @p2, @p3, '06:00', 0, @p4, 0, @p4, 0)", Guid.NewGuid, night, b4, thursday, thursday.AddHours(30))
+        TT.Service = True
+        Try
+            TT.cls_time_calculation.puss_calculate_time_for_datespan(thursday, thursday, cfg, True)
+        Finally
+            TT.Service = False
+        End Try
+        Assert.Equal("18:00/0 22:05/8 22:25/8 06:00/0", Stamps(b4))
     End Sub
 
     <Fact>

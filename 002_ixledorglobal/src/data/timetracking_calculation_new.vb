@@ -128,7 +128,7 @@ Partial Public Class timetracking
                                             shiftworth.cls_timebookings.Automatic_booking = True
                                             lst_auto_break_timeperiod.Add(break)
                                         End If
-                                    ElseIf firstRecord.Time > lastRecord.Time AndAlso firstRecord.Time > BreakTime_from AndAlso lastRecord.Time > BreakTime_to Then
+                                    ElseIf firstRecord.Time > lastRecord.Time AndAlso ((firstRecord.Time > BreakTime_from AndAlso lastRecord.Time > BreakTime_to) OrElse firstRecord.Time < BreakTime_from) Then
                                         If timerecord.Type = 9 And (timerecord.Time = BreakTime_from Or timerecord.Time = BreakTime_to) Then
                                             lst_auto_break_timeperiod.Add(break)
                                         ElseIf timerecord.Type = 8 Then
