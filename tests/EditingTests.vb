@@ -140,6 +140,7 @@ Public Class EditingTests
         Assert.Equal({"Lieferschein", "01.03.2024", "True"}, {loaded.name, loaded.created.ToShortDateString, loaded.active.ToString})
         Assert.Equal({"Feld 1", "Feld 2"}, loaded.lst_form_template_items.OrderBy(Function(x) x.sorting).Select(Function(x) x.field1))
         Assert.Contains(t.id, t.prs_load_list().Select(Function(x) x.id))
+        Assert.NotNull(db.Sql(form_templates.cls_form_templates.default_view))
     End Sub
 
     <Fact>

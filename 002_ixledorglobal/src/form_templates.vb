@@ -48,7 +48,7 @@ Public Class form_templates
     End Class
     Public Class cls_form_templates
         Inherits form_templates.general
-        Public Const default_view As String = "SELECT * tbl_md_form_templates"
+        Public Const default_view As String = "SELECT * FROM tbl_md_form_templates"
 
 
         Public Property id As Guid
