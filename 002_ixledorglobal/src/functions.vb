@@ -16,7 +16,7 @@ Public Class functions
             Dim p_Type As System.Type = objekt.GetType()
             Dim ser As New System.Xml.Serialization.XmlSerializer(p_Type)
             Dim nREADER As XmlReader
-            Using fs As New FileStream(pfad, FileMode.Open)
+            Using fs As New FileStream(pfad, FileMode.Open, FileAccess.Read)
                 nREADER = XmlReader.Create(fs)
                 Return CType(ser.Deserialize(nREADER), T)
             End Using
