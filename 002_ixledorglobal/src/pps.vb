@@ -82,9 +82,10 @@ Public Class PPS
                     Item_.pus_AcceptChanges()
                 Next
             Catch ex As Exception
-                ' A failed load leaves the list Nothing, not empty; callers must check for
-                ' Nothing.
+                ' A failed load leaves the list Nothing, not empty, and the error is passed on
+                ' to the caller.
                 ListOfMachineryAndShiftsheduleGroup = Nothing
+                Throw
             End Try
         End Sub
 
@@ -98,6 +99,7 @@ Public Class PPS
 
             Catch
                 ListOfMachineryGroup = Nothing
+                Throw
             End Try
         End Sub
 
@@ -112,6 +114,7 @@ Public Class PPS
 
             Catch
                 ListOfShiftsheduleGroup = Nothing
+                Throw
             End Try
         End Sub
 
