@@ -219,19 +219,18 @@ Partial Public Class timetracking
                             .Day_31_kw = timetracking_functions.pusf_GetWeekNumber(shiftworth.Date)
                     End Select
                     ' These markers run on every call, not only on the last worth of a row, so
-                    ' they are in place however the worths are ordered. They test date_to, not the
-                    ' row's own month. With a date_to of 28 February, days 29, 30 and 31 all get
-                    ' "(NULL)". With 30 April, only day 31 does. In a range ending 31 March, a
-                    ' February row gets no marker.
-                    If date_to.Day < 31 Then
+                    ' they are in place however the worths are ordered. They test the length of
+                    ' the row's own month. A February 2023 row gets "(NULL)" on days 29, 30 and
+                    ' 31, an April row only on day 31.
+                    If Date.DaysInMonth(.Year, .Month) < 31 Then
                         ' Only the value text is replaced. The colour and calendar week of that
                         ' day stay as they were.
                         .Day_31 = "(NULL)"
                     End If
-                    If date_to.Day < 30 Then
+                    If Date.DaysInMonth(.Year, .Month) < 30 Then
                         .Day_30 = "(NULL)"
                     End If
-                    If date_to.Day < 29 Then
+                    If Date.DaysInMonth(.Year, .Month) < 29 Then
                         .Day_29 = "(NULL)"
                     End If
                 End With
