@@ -167,9 +167,9 @@ Public Class timetracking_functions
 
     Public Shared Function pusf_convert_timestring_to_timespan(value As String) As TimeSpan
         Try
-            ' Going through Date and the culture's long time string keeps only the time of day;
-            ' any date part in value is dropped. Example: "08:30" gives 08:30:00.
-            Return TimeSpan.Parse(CDate(value).ToLongTimeString)
+            ' Only the time of day of the parsed value is kept; any date part in value is
+            ' dropped. Example: "08:30" gives 08:30:00.
+            Return CDate(value).TimeOfDay
         Catch ex As Exception
             Throw ex
         End Try

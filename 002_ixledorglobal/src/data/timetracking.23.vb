@@ -197,9 +197,8 @@ Partial Class timetracking
                                 .Id = Guid.NewGuid()
                                 .Id_device = ttr.ID_Device
                                 .Cardnumber = ttr.Cardnumber
-                                ' Going through DateTime and back keeps only the time of day, read
-                                ' in the current culture's format.
-                                .Time = System.TimeSpan.Parse(System.DateTime.Parse(ttr.Time_str).ToLongTimeString())
+                                ' Only the time of day of the parsed value is kept.
+                                .Time = System.DateTime.Parse(ttr.Time_str).TimeOfDay
                                 .Date = System.DateTime.Parse(ttr.Date_str)
                                 .Type = ttr.State
                                 ' The custom format writes a literal dot before the hours, so
@@ -239,7 +238,7 @@ Partial Class timetracking
                     .Id_employee = IdEmployee
                     .Id_device = TempTimerecords.ID_Device
                     .Cardnumber = TempTimerecords.Cardnumber
-                    .Time = System.TimeSpan.Parse(System.DateTime.Parse(TempTimerecords.Time_str).ToLongTimeString())
+                    .Time = System.DateTime.Parse(TempTimerecords.Time_str).TimeOfDay
                     .Date = System.DateTime.Parse(TempTimerecords.Date_str)
                     .Type = Type
                     .State = TempTimerecords.State
