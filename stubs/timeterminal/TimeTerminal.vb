@@ -1,4 +1,4 @@
-' Stand-in for the time-clock terminal that cls_timerecordingtool (002 data/TimeTracking.4.vb) talks to
+' Stand-in for the time-clock terminal that cls_timerecordingtool (002 data/timetracking.devices.vb) talks to
 ' over TCP. It listens on the address and port it is given (a setting of its caller) and answers each
 ' command STX <letters> <value> CR with STX <reply> CR, from the records it is given:
 '   D<nn>     select the terminal with this two-digit id  → "A", or "N" for another id
