@@ -54,20 +54,20 @@ Partial Public Class timetracking
                     ' running is never flagged for its breaks.
                     If obj_bookingdate_to < Now Then
                         'the booking start date is not in the future
-                        Dim int_break_length_sum As Integer = 0
-                        ' With no break records the sum stays 0, so any planned break or pause
-                        ' gives a mismatch.
+                        Dim int_planned_break_length As Integer = 0
+                        ' The planned amount is the sum of the worktime's breaks. With no planned
+                        ' breaks the sum stays 0, so any booked break or pause gives a mismatch.
                         For Each cls_break_record As cls_worktime In worktime.List_Break
-                            int_break_length_sum += cls_break_record.Worktime_summary
+                            int_planned_break_length += cls_break_record.Worktime_summary
                         Next
 
-                        ' The planned amount is Break plus Pause. It must match the recorded sum
+                        ' The booked amount is Break plus Pause. It must match the planned sum
                         ' exactly; there is no tolerance.
-                        Dim int_length_summary As Integer = shiftworth.cls_timebookings.Break + shiftworth.cls_timebookings.Pause
+                        Dim int_booked_break_length As Integer = shiftworth.cls_timebookings.Break + shiftworth.cls_timebookings.Pause
                         ' Any difference flags the day and clears Finished, so the day is not
                         ' treated as complete.
-                        If int_length_summary <> int_break_length_sum Then
-                            If int_length_summary < int_break_length_sum Then
+                        If int_booked_break_length <> int_planned_break_length Then
+                            If int_booked_break_length < int_planned_break_length Then
                                 'the employee took to little break
                                 shiftworth.cls_timebookings.Fail = True
                                 shiftworth.cls_timebookings.Fail_number = TimeCalculationExceptions.NOT_ENOUGH_BREAK
@@ -79,7 +79,7 @@ Partial Public Class timetracking
                                 If cls_timecalc_config.Show_exception_not_enough_break Then
                                     cls_timetracking_protocol.prss_write_timetracking_protocol(shiftworth.cls_timebookings, "Der Mitarbeiter hat zu wenig Pause genommen. - Dauer: " & shiftworth.cls_timebookings.Pause & " am " & shiftworth.Date.ToShortDateString, True)
                                 End If
-                            ElseIf int_length_summary > int_break_length_sum Then
+                            ElseIf int_booked_break_length > int_planned_break_length Then
                                 'the employee took to much break
                                 shiftworth.cls_timebookings.Fail = True
                                 shiftworth.cls_timebookings.Fail_number = TimeCalculationExceptions.TOO_MUCH_BREAK
