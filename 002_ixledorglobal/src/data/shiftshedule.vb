@@ -579,19 +579,15 @@ Partial Public Class timetracking
                 For Each cls_shiftshedule_worth In lst_ShiftsheduleWorth
                     list_IDs(0).value = cls_shiftshedule_worth.Id_employee
                     list_IDs(1).value = cls_shiftshedule_worth.Date
-                    Try
-                        ' Days without a booking row get one created and their time records
-                        ' calculated. Days with a row are filled from it.
-                        If variables.cls_database_global.puf_select_aggregate(Of Integer)("*", "tbl_td_time_bookings", list_IDs, database.IDatabase.aggregate_type.Count) = 0 Then
-                            cls_shiftshedule_worth.cls_timebookings = cls_shiftshedule_worth.puf_GetTimebooking(cls_shiftshedule_worth.Id_employee, cls_shiftshedule_worth.Date)
-                            cls_shiftshedule_worth.cls_timebookings.pus_calculate_timerecords()
-                        Else
+                    ' Days without a booking row get one created and their time records
+                    ' calculated. Days with a row are filled from it.
+                    If variables.cls_database_global.puf_select_aggregate(Of Integer)("*", "tbl_td_time_bookings", list_IDs, database.IDatabase.aggregate_type.Count) = 0 Then
+                        cls_shiftshedule_worth.cls_timebookings = cls_shiftshedule_worth.puf_GetTimebooking(cls_shiftshedule_worth.Id_employee, cls_shiftshedule_worth.Date)
+                        cls_shiftshedule_worth.cls_timebookings.pus_calculate_timerecords()
+                    Else
 
-                            variables.cls_database_global.pus_fill_class(Of cls_time_booking)(cls_shiftshedule_worth.cls_timebookings, "tbl_td_time_bookings", lst_Output_Fields, list_IDs)
-                        End If
-                    Catch ex As Exception
-                        Throw
-                    End Try
+                        variables.cls_database_global.pus_fill_class(Of cls_time_booking)(cls_shiftshedule_worth.cls_timebookings, "tbl_td_time_bookings", lst_Output_Fields, list_IDs)
+                    End If
 
 
                     cls_shiftshedule_worth.cls_timebookings.pus_AcceptChanges()
