@@ -21,9 +21,9 @@ Public Class MasterdataDbTests
     Public Sub D1_current_number_of_range_and_advance()
         Dim client = Guid.NewGuid
         StoreNumberRange(client, Guid.NewGuid, #1/1/2020#, "K", 17, 4)
-        Assert.Equal("K-10017", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #6/1/2024#, client, Guid.Empty))
+        Assert.Equal("K-0017", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #6/1/2024#, client, Guid.Empty))
         Assert.True(masterdata.cls_receipt_numbers.pusf_add_one_to_current_receiptnumber("Kunde", #6/1/2024#, client, Guid.Empty))
-        Assert.Equal("K-10018", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #6/1/2024#, client, Guid.Empty))
+        Assert.Equal("K-0018", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #6/1/2024#, client, Guid.Empty))
     End Sub
 
     <Fact>
@@ -34,12 +34,12 @@ Public Class MasterdataDbTests
         StoreNumberRange(client, loc2, #1/1/2023#, "C", 9, 0)
         db.Sql("INSERT INTO tbl_sys_masterdata_numbers (Id, Id_client, Id_location, Receipt, Start_date, Start, Number, Fixed_length) VALUES (@p0, @p1, @p2, 'Lieferant', @p3, 'L', 1, 0)", Guid.NewGuid, client, loc1, #1/1/2021#)
         Assert.Equal("A-5", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #12/31/2023#, client, loc1))
-        Assert.Equal("B-1007", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #1/1/2024#, client, loc1))
+        Assert.Equal("B-007", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #1/1/2024#, client, loc1))
         Assert.Equal("C-9", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #12/31/2023#, client, loc2))
         Assert.Equal("C-9", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #12/31/2023#, client, Guid.Empty))
         masterdata.cls_receipt_numbers.pusf_add_one_to_current_receiptnumber("Kunde", #12/31/2023#, client, loc1)
         Assert.Equal("A-6", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #12/31/2023#, client, loc1))
-        Assert.Equal("B-1007", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #1/1/2024#, client, loc1))
+        Assert.Equal("B-007", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #1/1/2024#, client, loc1))
         Assert.Equal("C-9", masterdata.cls_receipt_numbers.pusf_get_current_receiptnumber("Kunde", #12/31/2023#, client, loc2))
     End Sub
 

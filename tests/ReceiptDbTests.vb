@@ -54,9 +54,9 @@ Public Class ReceiptDbTests
             db.Sql("INSERT INTO tbl_sys_receipt (Id, Id_client, Id_location, Receipt, Start_date, Start, Binding_character, Number, Fixed_lenght) VALUES (@p0, @p1, @p2, 'offer', @p3, 'AN', '-', @p4, @p5)",
                    Guid.NewGuid, client, location, row(0), row(1), row(2))
         Next
-        Assert.Equal("AN-10041", Td.cls_receipt_numbers.pusf_get_current_receiptnumber("offer", #3/15/2024#, client, location))
+        Assert.Equal("AN-0041", Td.cls_receipt_numbers.pusf_get_current_receiptnumber("offer", #3/15/2024#, client, location))
         Assert.True(Td.cls_receipt_numbers.pusf_add_one_to_current_receiptnumber("offer", #3/15/2024#, client, location))
-        Assert.Equal("AN-10042", Td.cls_receipt_numbers.pusf_get_current_receiptnumber("offer", #3/15/2024#, client, Guid.Empty))
+        Assert.Equal("AN-0042", Td.cls_receipt_numbers.pusf_get_current_receiptnumber("offer", #3/15/2024#, client, Guid.Empty))
         Assert.Equal("AN-7", Td.cls_receipt_numbers.pusf_get_current_receiptnumber("offer", #12/31/2023#, client, location))
     End Sub
 

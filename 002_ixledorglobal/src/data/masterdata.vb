@@ -142,12 +142,13 @@ Public Class masterdata
 
                 Dim num As Integer = 0
                 ' Fixed_length and Number are held as strings and converted here. With
-                ' Fixed_length "4" and Number "17", num is 10^4 + 17 = 10017. With Fixed_length
-                ' "0", Number "17" is used as it stands, giving 17. num is an Integer, so from a
-                ' length of 10 upward 10^length is beyond its range and CInt throws
-                ' OverflowException.
+                ' Fixed_length "4" and Number "17", num is 10^4 + 17 = 10017, of which the last
+                ' four digits "0017" are used. With Fixed_length "0", Number "17" is used as it
+                ' stands, giving 17. num is an Integer, so from a length of 10 upward 10^length
+                ' is beyond its range and CInt throws OverflowException.
                 If CDbl(cRN.Fixed_length) > 0 Then
                     num = CInt(10 ^ CDbl(cRN.Fixed_length) + CDbl(cRN.Number))
+                    Return cRN.Start & cRN.Binding_character & num.ToString.Substring(num.ToString.Length - CInt(cRN.Fixed_length))
                 Else
                     num = CInt(cRN.Number)
                 End If

@@ -373,20 +373,20 @@ Namespace data
                     Dim number As New Integer
                     ' Wertbereich für den Druck erstellen
                     If cls_receipt_number.Fixed_lenght > 0 Then
-                        ' With a fixed length, 10 to that power is added to the counter, so the
-                        ' number prints with leading zeros behind a leading 1. Example:
-                        ' Fixed_lenght 4 and Number 37 give 10037. A counter at or above that
-                        ' power of ten carries into the leading digit, for example 12000 gives
-                        ' 22000. The sum is converted to Integer, so a Fixed_lenght above 9
-                        ' overflows.
+                        ' With a fixed length, 10 to that power is added to the counter, and
+                        ' the last Fixed_lenght digits print with leading zeros. Example:
+                        ' Fixed_lenght 4 and Number 37 give 10037, printed as 0037. A counter at
+                        ' or above that power of ten keeps only its last digits, for example
+                        ' 12000 prints as 2000. The sum is converted to Integer, so a
+                        ' Fixed_lenght above 9 overflows.
                         number = 10D ^ cls_receipt_number.Fixed_lenght + cls_receipt_number.Number
                     Else
                         number = cls_receipt_number.Number
                     End If
 
-                    ' Example: Start "RE" and Binding_character "-" with 10037 give "RE-10037". A
+                    ' Example: Start "RE" and Binding_character "-" with 0037 give "RE-0037". A
                     ' Nothing part adds nothing to the string.
-                    pusf_get_current_receiptnumber = cls_receipt_number.Start + cls_receipt_number.Binding_character + number.ToString
+                    pusf_get_current_receiptnumber = cls_receipt_number.Start + cls_receipt_number.Binding_character + If(cls_receipt_number.Fixed_lenght > 0, number.ToString.Substring(number.ToString.Length - cls_receipt_number.Fixed_lenght), number.ToString)
 
                 Catch ex As Exception
                     Throw ex
