@@ -211,6 +211,7 @@ Public Class ShiftscheduleTests
         Dim config As New TT.Shiftshedule_Configuration(client, location)
         config.pus_Fill(client, location)
         Assert.Equal(50, db.Sql("SELECT Column_width FROM tbl_sys_shiftshedule_configuration WHERE Id_client = @p0", client))
+        Assert.Equal(System.Drawing.ColorTranslator.FromHtml(config.HtmlColorSaturday), config.colorSaturday)
         config.Column_width = 80
         config.HtmlColorHoliday = "#00FF00"
         config.pus_Save()

@@ -326,11 +326,10 @@ Namespace data
                 Set(ByVal Value As String)
                     If Value <> Nothing Then
                         prs_Property_Changed(_htmlColorHoliday, Value, "HtmlColorHoliday")
-                        ' colorHoliday is assigned only here, after the string has been handed to
-                        ' prs_Property_Changed. The initializer of _htmlColorHoliday does not run
-                        ' this setter, so until the setter is called colorHoliday holds the
-                        ' default Color, which equals Color.Empty. A string
-                        ' ColorTranslator.FromHtml cannot parse throws from this setter.
+                        ' colorHoliday is assigned here, after the string has been handed to
+                        ' prs_Property_Changed, and starts from the default string in its own
+                        ' initializer. A string ColorTranslator.FromHtml cannot parse throws
+                        ' from this setter.
                         colorHoliday = System.Drawing.ColorTranslator.FromHtml(Value)
                     End If
                 End Set
@@ -339,7 +338,7 @@ Namespace data
             ''' Public field, in step with HtmlColorHoliday only through that setter. Writing it
             ''' directly leaves the stored string unchanged.
             ''' </summary>
-            Public colorHoliday As System.Drawing.Color
+            Public colorHoliday As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(_htmlColorHoliday)
 
             Public Property HtmlColorSaturday() As String
                 Get
@@ -348,13 +347,13 @@ Namespace data
                 Set(ByVal Value As String)
                     If Value <> Nothing Then
                         prs_Property_Changed(_htmlColorSaturday, Value, "HtmlColorSaturday")
-                        ' Same pairing as colorHoliday: colorSaturday stays Color.Empty until this
-                        ' setter runs.
+                        ' Same pairing as colorHoliday: colorSaturday keeps its default colour until
+                        ' this setter runs.
                         colorSaturday = System.Drawing.ColorTranslator.FromHtml(Value)
                     End If
                 End Set
             End Property
-            Public colorSaturday As System.Drawing.Color
+            Public colorSaturday As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(_htmlColorSaturday)
 
             Public Property HtmlColorSunday() As String
                 Get
@@ -367,7 +366,7 @@ Namespace data
                     End If
                 End Set
             End Property
-            Public colorSunday As System.Drawing.Color
+            Public colorSunday As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(_htmlColorSunday)
 
             Public Property HtmlEmployeePresent() As String
                 Get
@@ -382,7 +381,7 @@ Namespace data
                     End If
                 End Set
             End Property
-            Public colorEmployeePresent As System.Drawing.Color
+            Public colorEmployeePresent As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(_htmlEmployeePresent)
 
             Public Property HtmlEmployeeNotPresent() As String
                 Get
@@ -395,7 +394,7 @@ Namespace data
                     End If
                 End Set
             End Property
-            Public colorEmployeeNotPresent As System.Drawing.Color
+            Public colorEmployeeNotPresent As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(_htmlEmployeeNotPresent)
 
             Public Property HtmlEmployeeNoWork() As String
                 Get
@@ -408,7 +407,7 @@ Namespace data
                     End If
                 End Set
             End Property
-            Public colorEmployeeNoWork As System.Drawing.Color
+            Public colorEmployeeNoWork As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(_htmlEmployeeNoWork)
 
             Public Property HtmlSickWithoutCertificateOfDisability() As String
                 Get
@@ -418,12 +417,12 @@ Namespace data
                     If Value <> Nothing Then
                         prs_Property_Changed(_htmlSickWithoutCertificateOfDisability, Value, "HtmlSickWithoutCertificateOfDisability")
                         ' Same pairing: without a call to this setter,
-                        ' colorSickWithoutCertificateOfDisability keeps Color.Empty.
+                        ' colorSickWithoutCertificateOfDisability keeps its default colour.
                         colorSickWithoutCertificateOfDisability = System.Drawing.ColorTranslator.FromHtml(Value)
                     End If
                 End Set
             End Property
-            Public colorSickWithoutCertificateOfDisability As System.Drawing.Color
+            Public colorSickWithoutCertificateOfDisability As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(_htmlSickWithoutCertificateOfDisability)
 
             ''' <summary>
             ''' Ob die Schichtplanansicht automatisch aktuellisiert werden soll
