@@ -158,6 +158,11 @@ Public Class BalanceTests
         Assert.Equal(1.5D, TF.pusf_get_sick_count(2019, e))
         Assert.Equal(2D, TF.pusf_get_sick_count(#2/1/2019#, #2/28/2019#, e))
         Assert.Equal(3D, TF.pusf_get_sick_count(#1/1/2019#, #12/31/2019#, e))
+        ' A sick day planned ahead counts before any time booking exists.
+        Dim planned = Date.Today.AddYears(1)
+        db.StoreShift(e, planned, "Sick", 1D)
+        Assert.Equal(1D, TF.pusf_get_sick_count(planned.Year, e))
+        Assert.Equal({1D, 1D}, TT.statistic_sick.pusf_load_statistics_sick(planned.Year, e).Select(Function(r) {r.Summary, r.Day_summary}).Single)
     End Sub
 
     <Fact>

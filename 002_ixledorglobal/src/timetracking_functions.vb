@@ -901,11 +901,10 @@ SELECT @holiday - @used_holiday;"
             Dim scl_sql As New SqlClient.SqlCommand
             ' Today and future days count the planned shiftshedule.sick. Past days count booked
             ' Sick divided by Worktime_Summary_Decimal, e.g. 4 sick hours on an 8-hour day give
-            ' 0.5, and NULL or 0 worktime divides by 1 instead. Because of the inner join, days
-            ' without a time booking are not counted at all. GETDATE() is the database server's
-            ' date.
+            ' 0.5, and NULL or 0 worktime divides by 1 instead. Past days without a time booking
+            ' are not counted. GETDATE() is the database server's date.
             scl_sql.CommandText = "SELECT SUM(CASE WHEN CONVERT(date, GETDATE()) <= tbl_td_shiftshedule.Date THEN tbl_td_shiftshedule.sick else tbl_td_time_bookings.Sick / CASE WHEN tbl_td_time_bookings.Worktime_Summary_Decimal IS NULL THEN 1 ELSE CASE WHEN tbl_td_time_bookings.Worktime_Summary_Decimal = 0 THEN 1 ELSE tbl_td_time_bookings.Worktime_Summary_Decimal END END END) 
-                FROM tbl_td_shiftshedule INNER JOIN tbl_td_time_bookings ON tbl_td_shiftshedule.Date = tbl_td_time_bookings.date AND tbl_td_shiftshedule.ID_Employee = tbl_td_time_bookings.id_employee
+                FROM tbl_td_shiftshedule LEFT JOIN tbl_td_time_bookings ON tbl_td_shiftshedule.Date = tbl_td_time_bookings.date AND tbl_td_shiftshedule.ID_Employee = tbl_td_time_bookings.id_employee
                 WHERE tbl_td_shiftshedule.id_employee = @id_employee AND YEAR(tbl_td_shiftshedule.Date) = @year AND (tbl_td_shiftshedule.Sick <> 0)"
 
             scl_sql.Parameters.AddWithValue("year", year)

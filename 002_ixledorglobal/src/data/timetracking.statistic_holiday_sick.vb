@@ -842,17 +842,16 @@ Partial Public Class timetracking
                 ' used. For earlier dates the booked sick value is divided by
                 ' Worktime_Summary_Decimal, and a NULL or zero divisor is replaced by 1 so the
                 ' division cannot fail. Example: booked sick 4 with worktime 8 adds 0.5, and
-                ' booked sick 4 with worktime 0 adds 4. Because of the inner join, a day counts
-                ' only when both a schedule row and a time booking exist for that employee and
-                ' date, and this holds for future days too.
+                ' booked sick 4 with worktime 0 adds 4. An earlier day counts only when a time
+                ' booking exists for that employee and date.
                 Dim sql_sick_hour As String = "SELECT SUM(CASE WHEN CONVERT(date, GETDATE()) <= tbl_td_shiftshedule.Date THEN tbl_td_shiftshedule.sick else tbl_td_time_bookings.Sick / CASE WHEN tbl_td_time_bookings.Worktime_Summary_Decimal IS NULL THEN 1 ELSE CASE WHEN tbl_td_time_bookings.Worktime_Summary_Decimal = 0 THEN 1 ELSE tbl_td_time_bookings.Worktime_Summary_Decimal END END END) AS SickHours
-                        FROM tbl_td_shiftshedule INNER JOIN tbl_td_time_bookings ON tbl_td_shiftshedule.Date = tbl_td_time_bookings.date AND tbl_td_shiftshedule.ID_Employee = tbl_td_time_bookings.id_employee
+                        FROM tbl_td_shiftshedule LEFT JOIN tbl_td_time_bookings ON tbl_td_shiftshedule.Date = tbl_td_time_bookings.date AND tbl_td_shiftshedule.ID_Employee = tbl_td_time_bookings.id_employee
                         WHERE tbl_td_shiftshedule.id_employee = @IdEmployee AND MONTH(tbl_td_shiftshedule.Date) = @DateMonth AND YEAR(tbl_td_shiftshedule.Date) = @DateYear AND (tbl_td_shiftshedule.Sick <> 0)"
                 ' COUNT skips rows whose CASE value is NULL, so a day is counted only when the
-                ' chosen sick value is present. It uses the same today cut-off and the same inner
-                ' join as the hours query, so both figures are taken from the same rows.
+                ' chosen sick value is present. It uses the same today cut-off and the same join
+                ' as the hours query, so both figures are taken from the same rows.
                 Dim sql_sick_day As String = "SELECT COUNT(CASE WHEN CONVERT(date, GETDATE()) <= tbl_td_shiftshedule.Date THEN tbl_td_shiftshedule.sick else tbl_td_time_bookings.Sick END) AS SickDays
-                        FROM tbl_td_shiftshedule INNER JOIN tbl_td_time_bookings ON tbl_td_shiftshedule.Date = tbl_td_time_bookings.date AND tbl_td_shiftshedule.ID_Employee = tbl_td_time_bookings.id_employee
+                        FROM tbl_td_shiftshedule LEFT JOIN tbl_td_time_bookings ON tbl_td_shiftshedule.Date = tbl_td_time_bookings.date AND tbl_td_shiftshedule.ID_Employee = tbl_td_time_bookings.id_employee
                         WHERE tbl_td_shiftshedule.id_employee = @IdEmployee AND MONTH(tbl_td_shiftshedule.Date) = @DateMonth AND YEAR(tbl_td_shiftshedule.Date) = @DateYear AND (tbl_td_shiftshedule.Sick <> 0)"
                 Dim cmd_sick_hour As New SqlCommand(sql_sick_hour)
                 Dim cmd_sick_day As New SqlCommand(sql_sick_day)
