@@ -148,7 +148,6 @@ Public Class masterdata
                 ' is beyond its range and CInt throws OverflowException.
                 If CDbl(cRN.Fixed_length) > 0 Then
                     num = CInt(10 ^ CDbl(cRN.Fixed_length) + CDbl(cRN.Number))
-                    Return cRN.Start & cRN.Binding_character & num.ToString.Substring(num.ToString.Length - CInt(cRN.Fixed_length))
                 Else
                     num = CInt(cRN.Number)
                 End If
@@ -157,7 +156,7 @@ Public Class masterdata
                 ' own. Start "RE", Binding_character "-" and num 17 give "RE-17". VB's & treats a
                 ' Nothing operand as an empty string, so an unset prefix or binding character
                 ' simply drops out.
-                Return cRN.Start & cRN.Binding_character & num.ToString
+                Return cRN.Start & cRN.Binding_character & If(CDbl(cRN.Fixed_length) > 0, num.ToString.Substring(num.ToString.Length - CInt(cRN.Fixed_length)), num.ToString)
 
             Catch ex As Exception
                 Throw (ex)
